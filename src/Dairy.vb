@@ -1,0 +1,254 @@
+Imports System.Math
+
+''' <summary>
+''' Every exit from DairyCalc returns a DairyRisk whose four fields are never NaN. A NaN or any
+''' exception ends as 0.
+''' </summary>
+Module Dairy
+
+    ''' <summary>
+    ''' Tier2 reads override values from xmlTier2(0). A missing node or a non-numeric value throws
+    ''' into the Catch, which zeroes all four outputs, so a zero result can also mean the
+    ''' calculation failed.
+    ''' </summary>
+    Function DairyCalc(ByVal Tier2 As Boolean, ByVal pastConc As Double, ByVal waterConc As Double, ByVal CPF As Single, ByVal RecType As String, _
+                       ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
+                       ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single, ByVal SA As Single, _
+                       ByVal WV As Single, ByVal VC As Single, ByVal FSW As Single, ByVal LFeed As Single, ByVal LPasture As Single, ByVal L As Single, _
+                       ByVal UF2 As Single, ByVal Tco As Single) As DairyRisk
+        'Integrated D-R Calculation
+        '****************************************************************************************************************
+        'Purpose - This code is designed to allow the user to revise any of the calculations used in the program.
+        'History - Original code August 2008 Version 6
+        '****************************************************************************************************************
+        Dim PastIntake, WaterIntake As Double
+        Dim IFS As Single = 115 '(mg/day) Incidental Soil Ingestion Rate
+        Dim IFSM As Single = 575 'mg/day Incidental Soil Ingestion Rate for Mothers Milk Ingestion
+        Dim BW As Single = 22 ' kg Beef Cow Body Weight
+        Dim WaterIngestion As Single = 110
+        Dim ED As Integer = 350
+        Dim DerivedConc As Double
+        Dim CFEnggByDepRate As Double
+        Dim CFPasture As Double
+        Dim TotalPasture As Double
+        Dim TD As Double
+        Dim Fdoses As Single = 0
+        Dim FracDayGrz As Single = 0.01
+        Dim FracDayFeed As Single = 0.05
+        Dim Uptake As Double
+        Dim MMIntake As Double
+        Dim Tf As Integer
+        Dim OutcomeDairy As New DairyRisk
+        Dim BioConcEgg As Double
+        Dim DairyFHHigh As Single
+        Dim DairyLeafyHigh As Single
+        Dim DairyExposedHigh As Single
+        Dim DairyProtectedHigh As Single
+        Dim DairyFHMean As Single
+        Dim DairyLeafyMean As Single
+        Dim MMF As Single
+        Dim ChronicCalc As Double
+        Dim SoilIntake As Double
+        Dim ForageIntake As Double
+        Dim FeedIntake As Double
+        Dim Intake3rdTri, Intake0to2, Intake2to9, Intake2to16, Intake16to30, Intake16to70 As Double
+        Dim ChronicDose0to2, ChronicDose2to16, ChronicDose16to70 As Double
+        Dim MMCancerCalc As Double
+        Dim MMChronicCalc As Double
+        Dim Risk3rdTri, Risk0to2, Risk2to9, Risk2to16, Risk16to30, Risk16to70 As Double
+        'multimedia calculation
+        Dim MediaConcMMSoil As Double
+        ' WorkerEF is a Single, and assigning it to the Integer ED rounds it to a whole number of
+        ' days.
+        Try
+
+            'Assign the worker Exposure Frequency
+            If RecType = "Worker" Then ED = WorkerEF
+
+            'Assign Fraction of Homegrown Foods
+            Select Case IntakePercentile
+                ' A percentile other than "HighEnd" or "Mean" leaves all six factors at 0, so
+                ' every intake, dose and risk comes out 0.
+                Case Is = "HighEnd"
+                    DairyFHHigh = 15.9
+                    DairyLeafyHigh = 116
+                    DairyFHMean = 61.4
+                    DairyLeafyMean = 15.9
+                    DairyExposedHigh = 15.9
+                    DairyProtectedHigh = 13.2
+                Case Is = "Mean"
+                    DairyFHHigh = 5.4
+                    DairyLeafyHigh = 50.9
+                    DairyFHMean = 23.3
+                    DairyLeafyMean = 5.4
+                    DairyExposedHigh = 5.4
+                    DairyProtectedHigh = 4.3
+            End Select
+
+            'Assign MM Impacts
+            Select Case MMIntakePercentile
+                ' MMF defaults equal DairyExposedHigh for the same percentile (15.9 and 5.4).
+                Case Is = "HighEnd"
+                    MMF = 15.9
+                Case Is = "Mean"
+                    MMF = 5.4
+            End Select
+
+
+            If Tier2 = True Then
+
+                ' The string needs at least six comma-separated values, in the order of the six
+                ' variables. Each token converts implicitly to Single, and too few tokens or a
+                ' non-numeric token throws into the Catch.
+                If xmlTier2(0).Item("BDIROn").InnerText = "Y" Then
+                    Select Case IntakePercentile
+                        Case "HighEnd"
+                            Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("HighEnd").InnerText
+                            Dim TokenList As New List(Of String)(Tier2Item.Split(","))
+                            DairyFHHigh = TokenList(0)
+                            DairyLeafyHigh = TokenList(1)
+                            DairyFHMean = TokenList(2)
+                            DairyLeafyMean = TokenList(3)
+                            DairyExposedHigh = TokenList(4)
+                            DairyProtectedHigh = TokenList(5)
+                        Case "Mean"
+                            Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("Mean").InnerText
+                            Dim TokenList As New List(Of String)(Tier2Item.Split(","))
+                            DairyFHHigh = TokenList(0)
+                            DairyLeafyHigh = TokenList(1)
+                            DairyFHMean = TokenList(2)
+                            DairyLeafyMean = TokenList(3)
+                            DairyExposedHigh = TokenList(4)
+                            DairyProtectedHigh = TokenList(5)
+                    End Select
+                    Select Case MMIntakePercentile
+                        Case "HighEnd"
+                            Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("HighEnd").InnerText
+                            Dim TokenList As New List(Of String)(Tier2Item.Split(","))
+                            ' The fifth token is DairyExposedHigh's slot, which keeps the same
+                            ' pairing as the defaults.
+                            MMF = TokenList(4)
+                        Case "Mean"
+                            Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("Mean").InnerText
+                            Dim TokenList As New List(Of String)(Tier2Item.Split(","))
+                            MMF = TokenList(4)
+                    End Select
+                End If
+                ' This runs after the RecType check, so EF replaces the worker value as well.
+                If xmlTier2(0).Item("EFOn").InnerText = "Y" Then ED = xmlTier2(0).Item("EF").InnerText
+            End If
+
+            ' 70 years of 365 days gives 25550 days.
+            Tf = 365 * 70
+            If Tier2 = True Then
+                If xmlTier2(0).Item("Soil").Item("TfOn").InnerText = "Y" Then Tf = xmlTier2(0).Item("Soil").Item("Tf").InnerText
+            End If
+
+            ' Derived Concentration is a function of the untilled soil (Soil Stack Concentration in ug/kg dry soil wt), 
+            'the surface density of the soil stack, the radioactive half-life, the mixing depth, and the length of the soil stack
+            ' see section of background document on agricultural/home food pathways
+
+            CFEnggByDepRate = pastConc * DepRate * 86400 ' ug/m2/day
+            ' A zero HalfLife makes TD infinite rather than NaN. Exp(-TD * 0) is then NaN, so
+            ' DerivedConc falls to 0 below.
+            TD = 0.693 / HalfLife
+            If Double.IsNaN(TD) Then TD = 0 'divide by zero
+            ' This equals Tf - (1 - e^(-TD*Tf))/TD. For example, HalfLife = 0.693*Tf gives TD*Tf =
+            ' 1 and DerivedConc ≈ 0.368*Tf, about 9400 for Tf 25550.
+            DerivedConc = (Exp(-TD * Tf) - Exp(-TD * 0)) / TD + Tf
+            If Double.IsNaN(DerivedConc) Then DerivedConc = 0 'divide by zero
+
+            'Ingestion rate of soil in pasture feed
+            PastIntake = ((CFEnggByDepRate * DerivedConc) / (TD * SD * 1333 * Tf))
+            If Double.IsNaN(PastIntake) Then PastIntake = 0 'divide by zero
+
+            Uptake = PastIntake * UF2
+
+            'Dose Calculations
+            CFEnggByDepRate = pastConc * DepRate * 86400 'ug/m2/day
+            ' The factor 0.7/0.2*(1 - e^-4.5) ≈ 3.5*0.989 ≈ 3.46, so ChronicCalc is about 3.46
+            ' times the daily deposition.
+            ChronicCalc = CFEnggByDepRate * 0.7 / 0.2 * (1 - (Exp(-4.5)))
+
+            MMIntake = ChronicCalc + Uptake
+
+            'Calculate Multimedia intake
+            MediaConcMMSoil = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            If Double.IsNaN(MediaConcMMSoil) Then MediaConcMMSoil = 0 'divide by zero
+
+            'Soil Intake
+            SoilIntake = IFS * pastConc
+            'Water Intake
+            WaterIntake = WaterIngestion * FSW * MediaConcMMSoil
+
+            'Forage intake
+            ForageIntake = (1 - LFeed) * BW * 0 * 0
+            'Feed Intake
+            FeedIntake = LPasture * MMIntake * BW
+            'Pasture Intake
+            CFPasture = (1 - LPasture) * FracDayGrz * BW + LPasture * FracDayFeed * BW
+            ' Example: LPasture 0.5 and BW 22 give 0.5*0.01*22 + 0.5*0.05*22 = 0.11 + 0.55 = 0.66.
+            TotalPasture = CFPasture * PastIntake
+
+            'Daily intake
+            BioConcEgg = (SoilIntake + WaterIntake + ForageIntake + FeedIntake + TotalPasture) * Tco
+
+            ' In VB "/" always yields Double, so ED/365 is a fraction (350/365 ≈ 0.959) and is not
+            ' truncated to 0.
+            Intake3rdTri = BioConcEgg * DairyFHHigh * GRAF * L * (ED / 365) * 0.000001
+            Intake0to2 = BioConcEgg * DairyLeafyHigh * GRAF * L * (ED / 365) * 0.000001
+            Intake2to9 = BioConcEgg * DairyFHMean * GRAF * L * (ED / 365) * 0.000001
+            Intake2to16 = BioConcEgg * DairyLeafyMean * GRAF * L * (ED / 365) * 0.000001
+            Intake16to30 = BioConcEgg * DairyExposedHigh * GRAF * L * (ED / 365) * 0.000001
+            Intake16to70 = BioConcEgg * DairyProtectedHigh * GRAF * L * (ED / 365) * 0.000001
+            ' The weights 2/70 + 14/70 + 54/70 sum to 1, a 70-year average over the 0–2, 2–16 and
+            ' 16–70 factors. ED is not applied to the chronic dose.
+            ChronicDose0to2 = BioConcEgg * DairyLeafyHigh * GRAF * L * 0.000001 * 2 / 70
+            ChronicDose2to16 = BioConcEgg * DairyLeafyMean * GRAF * L * 0.000001 * 14 / 70
+            ChronicDose16to70 = BioConcEgg * DairyProtectedHigh * GRAF * L * 0.000001 * 54 / 70
+
+            'Mothers milk
+            MMCancerCalc = BioConcEgg * MMF * GRAF * L * (ED / 365) * 0.000001
+            ' This matches MMCancerCalc without the ED/365 fraction.
+            MMChronicCalc = BioConcEgg * MMF * GRAF * L * 0.000001
+
+            'Risk Assessment
+            Risk3rdTri = Intake3rdTri * CPF * 10 * ged3rdTrimester / 70      '3rd Trimester - note the 10 multipler for "children"
+            Risk0to2 = Intake0to2 * CPF * 10 * ged0to2 / 70 '0 to 2 yr.- note the 10 multiplier for "children"
+            Risk2to9 = Intake2to9 * CPF * 3 * ged2to9 / 70 '2 to 9 yr.- note the 3 multiplier for "children"
+            Risk2to16 = Intake2to16 * CPF * 3 * ged2to16 / 70 '2 to 16 yr.- note the 3 multiplier for "children"
+            Risk16to30 = Intake16to30 * CPF * 1 * ged16to30 / 70 '16 to 30 yr.- note the 1 multiplier for "adults"
+            Risk16to70 = Intake16to70 * CPF * 1 * ged16to70 / 70    '16 to 70 yr.- note the 1 multiplier for "adults"
+
+            ' Cancer is the sum of all six bins, each scaled by its age multiplier and its ged
+            ' value over 70.
+            OutcomeDairy.Cancer = Risk3rdTri + Risk0to2 + Risk2to9 + Risk2to16 + Risk16to30 + Risk16to70
+            OutcomeDairy.ChronicDose = ChronicDose0to2 + ChronicDose2to16 + ChronicDose16to70
+            OutcomeDairy.MMCancerDose = MMCancerCalc
+            OutcomeDairy.MMChronicDose = MMChronicCalc
+
+            ' A NaN from any earlier step, such as a 0/0, propagates to here and is reported as 0.
+            If Double.IsNaN(OutcomeDairy.Cancer) = True Then
+                OutcomeDairy.Cancer = 0
+            End If
+            If Double.IsNaN(OutcomeDairy.ChronicDose) = True Then
+                OutcomeDairy.ChronicDose = 0
+            End If
+            If Double.IsNaN(OutcomeDairy.MMCancerDose) = True Then
+                OutcomeDairy.MMCancerDose = 0
+            End If
+            If Double.IsNaN(OutcomeDairy.MMChronicDose) = True Then
+                OutcomeDairy.MMChronicDose = 0
+            End If
+
+            Return OutcomeDairy
+        Catch ex As Exception
+            OutcomeDairy.Cancer = 0
+            OutcomeDairy.ChronicDose = 0
+            OutcomeDairy.MMCancerDose = 0
+            OutcomeDairy.MMChronicDose = 0
+            Return OutcomeDairy
+        End Try
+    End Function
+
+End Module

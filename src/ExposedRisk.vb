@@ -1,0 +1,9 @@
+''' <summary>
+''' Four Double totals, matching the other pathway risk structures.
+''' </summary>
+Public Structure ExposedRisk
+    Dim Cancer As Double
+    Dim ChronicDose As Double
+    Dim MMCancerDose As Double
+    Dim MMChronicDose As Double
+End Structure

@@ -1,0 +1,9 @@
+''' <summary>
+''' Same four-field layout as the other pathway risk structures here.
+''' </summary>
+Public Structure PorkRisk
+    Dim Cancer As Double
+    Dim ChronicDose As Double
+    Dim MMCancerDose As Double
+    Dim MMChronicDose As Double
+End Structure
