@@ -166,7 +166,7 @@ Partial Module Main
 
                 ' RMP maps to LongTerm24HR unless CalcMethod is HighEnd, which includes Mean.
                 ' Unrecognised values also fall back to LongTerm24HR. The comparisons are exact,
-                ' so the spellings, including SendentaryPassive8HR, must match DBRType1 as stored.
+                ' so the spellings, including SedentaryPassive8HR, must match DBRType1 as stored.
                 ' LifeStageRMP is used only in the first inhalation pass.
                 If DBRType1 = "RMP" And CalcMethod = "Derived" Then
                     LifeStageRMP = "LongTerm24HR"
@@ -174,8 +174,8 @@ Partial Module Main
                     LifeStageRMP = "RMP"
                 ElseIf DBRType1 = "LongTerm24HR" Then
                     LifeStageRMP = "LongTerm24HR"
-                ElseIf DBRType1 = "SendentaryPassive8HR" Then
-                    LifeStageRMP = "SendentaryPassive8HR"
+                ElseIf DBRType1 = "SedentaryPassive8HR" Then
+                    LifeStageRMP = "SedentaryPassive8HR"
                 ElseIf DBRType1 = "Light8HR" Then
                     LifeStageRMP = "Light8HR"
                 ElseIf DBRType1 = "Moderate8HR" Then
@@ -236,7 +236,7 @@ Partial Module Main
                     GLCBeef = BeefGLC.MMCancerDose
                 End If
                 If FlagDairy Then
-                    DairyGLC = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
+                    DairyGLC = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
                     GLCCancerDairy = DairyGLC.Cancer
                     GLCDairy = DairyGLC.MMCancerDose
                 End If
@@ -246,12 +246,12 @@ Partial Module Main
                     GLCPig = PorkGLC.MMCancerDose
                 End If
                 If FlagChicken Then
-                    PoultryGLC = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                    PoultryGLC = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                     GLCCancerChick = PoultryGLC.Cancer
                     GLCChick = PoultryGLC.MMCancerDose
                 End If
                 If FlagEgg Then
-                    EggGLC = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                    EggGLC = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                     GLCCancerEgg = EggGLC.Cancer
                     GLCEgg = EggGLC.MMCancerDose
                 End If
@@ -477,7 +477,7 @@ Partial Module Main
 
                         'calculate intake for dairy
                         If FlagDairy Then
-                            DairyMMGLC = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Dairy, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
+                            DairyMMGLC = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Dairy, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
                             GLCDairy = DairyMMGLC.MMCancerDose
                         End If
 
@@ -489,13 +489,13 @@ Partial Module Main
 
                         'calculate intake for chicken
                         If FlagChicken Then
-                            PoultryMMGLC = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Chick, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            PoultryMMGLC = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Chick, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                             GLCChick = PoultryMMGLC.MMCancerDose
                         End If
 
                         'calculate intake for eggs
                         If FlagEgg Then
-                            EggMMGLC = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Egg, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            EggMMGLC = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntakePct.Egg, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                             GLCEgg = EggMMGLC.MMCancerDose
                         End If
 
@@ -739,7 +739,7 @@ Partial Module Main
 
                     'calculate intake for dairy
                     If FlagDairy Then
-                        DairyGLC1 = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Dairy, MMIntakePct.Dairy, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
+                        DairyGLC1 = DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Dairy, MMIntakePct.Dairy, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 69)))
                         GLCCancerDairy = DairyGLC1.Cancer
                         GLCDairy = DairyGLC1.MMCancerDose
                     End If
@@ -753,14 +753,14 @@ Partial Module Main
 
                     'calculate intake for chicken
                     If FlagChicken Then
-                        PoultryGLC1 = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Chick, MMIntakePct.Chick, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                        PoultryGLC1 = PoultryCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Chick, MMIntakePct.Chick, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(inc + 2, 71)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                         GLCCancerChick = PoultryGLC1.Cancer
                         GLCChick = PoultryGLC1.MMCancerDose
                     End If
 
                     'calculate intake for eggs
                     If FlagEgg Then
-                        EggGLC1 = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Egg, MMIntakePct.Egg, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                        EggGLC1 = EggsCalc(FlagTier2, GLCPollAdjUPremYrL1, WaterGLC, Val(rectArrayPol(inc + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, intakePct.Egg, MMIntakePct.Egg, Val(rectArrayPol(inc + 2, 74)), Val(rectArrayPol(inc + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(inc + 2, 70)), Val(rectArrayPol(inc + 2, 65)), Val(rectArrayPol(inc + 2, 66)), Val(rectArrayPol(inc + 2, 67)), Val(rectArrayPol(inc + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                         GLCCancerEgg = EggGLC1.Cancer
                         GLCEgg = EggGLC1.MMCancerDose
                     End If

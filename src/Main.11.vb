@@ -3,10 +3,7 @@ Imports System.Text
 Imports System.IO
 
 
-Module Main
-    Private Scenario As String
-    Private rectArrayGLCs(,) As String
-    Private sboutlog As StringBuilder
+Partial Module Main
 
     ''' <summary>
     ''' Splits TotalED years across the cancer age bins, starting at StartAge, and stores them in

@@ -56,7 +56,7 @@ Partial Module Main
         'Reads in additional format options
         If AMode Then
             ' Only files with a version above 16056 carry Append, ReceptorIndex and SourceName.
-            ' Older AERMOD-mode files get no append and RecInd -1.
+            ' Older AERMOD-mode files get no append, RecInd -1 and SrcName All.
             If xmlVal > 16056 Then
                 xmlAppend = doc.GetElementsByTagName("Append")
                 xmlReceptor = doc.GetElementsByTagName("ReceptorIndex")
@@ -83,8 +83,12 @@ Partial Module Main
             Else
                 RecInd = -1
                 TAppend = False
+                SrcName = "All"
             End If
         End If
+
+        'Set output path
+        OutputPath = xmlOutput(0).InnerText
 
         'Load GLC list
         GLCList = xmlGLCList(0).InnerText
@@ -123,6 +127,7 @@ Partial Module Main
                 Console.WriteLine("Reading GLC/Receptor List Failed")
                 outlog = "Error Reading Input File"
                 sboutlog.AppendLine(outlog)
+                Err1 = True
                 ' Returning here skips every remaining setting and all risk calculations. The
                 ' caller gets no exception, only this log line and the console message.
                 Exit Sub
@@ -165,6 +170,7 @@ Partial Module Main
             Console.WriteLine("Reading Pollutant List Failed")
             outlog = "Error Reading Input File"
             sboutlog.AppendLine(outlog)
+            Err1 = True
             ' Same early return as the GLC load. Every later setting and calculation is skipped.
             Exit Sub
         End Try
@@ -205,6 +211,7 @@ Partial Module Main
                     Console.WriteLine("Reading Pathway Receptor List Failed")
                     outlog = "Error Reading Input File"
                     sboutlog.AppendLine(outlog)
+                    Err1 = True
                     ' Same early return as the other list loads.
                     Exit Sub
                 End Try
@@ -230,9 +237,6 @@ Partial Module Main
                 sboutlog.AppendLine(outlog)
             End If
         End If
-
-        'Set output path
-        OutputPath = xmlOutput(0).InnerText
 
         'Print out risk scenario settings
         sboutlog.AppendLine("**********************************")

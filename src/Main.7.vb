@@ -446,7 +446,7 @@ Partial Module Main
                         DairyRiskO = DairyCalc(FlagTier2, PathwayCol4, PathwayCol2, Val(rectArrayPol(k + 2, 4)), RecType, CalcMethod, WorkerEF,
                                                0.15F, Deposition, IntakePercentile, IntakePercentile,
                                                Val(rectArrayPol(k + 2, 74)), Val(rectArrayPol(k + 2, 75)),
-                                               BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction,
+                                               BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction,
                                                HDairy, Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 69)))
                         CDI_DD = DairyRiskO.ChronicDose
                         CSS_DD = DairyRiskO.MMChronicDose
@@ -466,8 +466,8 @@ Partial Module Main
                         If CSS.ODOR = True Then THQ.ODOR = THQ.ODOR + CDI_DD / ORAL_ADJ_FACTOR
                         If CSS.GENERAL = True Then THQ.GENERAL = THQ.GENERAL + CDI_DD / ORAL_ADJ_FACTOR
                     End If
-                    ' Pig, chicken and egg share the PC water inputs and the PF crop fractions but
-                    ' take their own onsite feed, ground and per-animal pollutant column.
+                    ' Pig, chicken and egg share the PC water inputs but take their own crop
+                    ' fractions, onsite feed, ground and per-animal pollutant column.
                     If FlagPig = True Then
                         PorkRiskO = PorkCalc(FlagTier2, CHI_GLC, PathwayCol2, Val(rectArrayPol(k + 2, 4)), RecType, CalcMethod, WorkerEF,
                                    0.15F, Deposition, IntakePercentile, IntakePercentile,
@@ -503,7 +503,7 @@ Partial Module Main
                                    HPoultry, Val(rectArrayPol(k + 2, 71)),
                                    Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)),
                                    Val(rectArrayPol(k + 2, 68)),
-                                   PFLeafy, PFExposed, PFProtected, PFRoot)
+                                   CFLeafy, CFExposed, CFProtected, CFRoot)
                         CDI_PRD = PoultryRiskO.ChronicDose
                         CSS_PRD = PoultryRiskO.MMChronicDose
                         'Adding out by media for array
@@ -530,7 +530,7 @@ Partial Module Main
                                    HEggs, Val(rectArrayPol(k + 2, 70)),
                                    Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)),
                                     Val(rectArrayPol(k + 2, 68)),
-                                   PFLeafy, PFExposed, PFProtected, PFRoot)
+                                   EFLeafy, EFExposed, EFProtected, EFRoot)
                         CDI_ED = EggsRiskO.ChronicDose
                         CSS_ED = EggsRiskO.MMChronicDose
                         'Adding out by media for array
@@ -712,7 +712,7 @@ Partial Module Main
                                 HighEndDairyCalc = DairyCalc(FlagTier2, PathwayCol4, PathwayCol2, Val(rectArrayPol(k + 2, 4)), RecType, CalcMethod, WorkerEF,
                                                0.15F, Deposition, IntakePercentile, MMIntakeP.Dairy,
                                                Val(rectArrayPol(k + 2, 74)), Val(rectArrayPol(k + 2, 75)),
-                                               BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction,
+                                               BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction,
                                                HDairy, Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 69)))
                                 CSS_DD = HighEndDairyCalc.MMChronicDose
                             End If
@@ -735,7 +735,7 @@ Partial Module Main
                                            PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround,
                                            HPoultry, Val(rectArrayPol(k + 2, 71)), Val(rectArrayPol(k + 2, 65)),
                                            Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)), Val(rectArrayPol(k + 2, 68)),
-                                           PFLeafy, PFExposed, PFProtected, PFRoot)
+                                           CFLeafy, CFExposed, CFProtected, CFRoot)
                                 CSS_PRD = HighEndPoultryCalc.MMChronicDose
                             End If
                             'Eggs
@@ -747,7 +747,7 @@ Partial Module Main
                                            HEggs, Val(rectArrayPol(k + 2, 70)),
                                            Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)),
                                             Val(rectArrayPol(k + 2, 68)),
-                                           PFLeafy, PFExposed, PFProtected, PFRoot)
+                                           EFLeafy, EFExposed, EFProtected, EFRoot)
                                 CSS_ED = HighEndEggsCalc.MMChronicDose
                             End If
                             ' This must come after all reruns above, because CMOral2 sums the
@@ -1029,7 +1029,7 @@ Partial Module Main
                             DairyRiskO = DairyCalc(FlagTier2, PathwayCol4, PathwayCol2, Val(rectArrayPol(k + 2, 4)), RecType, CalcMethod, WorkerEF,
                                                    0.15F, Deposition, HighPerEggsCalc.Dairy, MMIntakeP.Dairy,
                                                    Val(rectArrayPol(k + 2, 74)), Val(rectArrayPol(k + 2, 75)),
-                                                   BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction,
+                                                   BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction,
                                                    HDairy, Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 69)))
                             CDI_DD = DairyRiskO.ChronicDose
                             CSS_DD = DairyRiskO.MMChronicDose
@@ -1084,7 +1084,7 @@ Partial Module Main
                                        HPoultry, Val(rectArrayPol(k + 2, 71)),
                                        Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)),
                                        Val(rectArrayPol(k + 2, 68)),
-                                       PFLeafy, PFExposed, PFProtected, PFRoot)
+                                       CFLeafy, CFExposed, CFProtected, CFRoot)
                             CDI_PRD = PoultryRiskO.ChronicDose
                             CSS_PRD = PoultryRiskO.MMChronicDose
                             'Adding out by media for array
@@ -1111,7 +1111,7 @@ Partial Module Main
                                        HEggs, Val(rectArrayPol(k + 2, 70)),
                                        Val(rectArrayPol(k + 2, 65)), Val(rectArrayPol(k + 2, 66)), Val(rectArrayPol(k + 2, 67)),
                                         Val(rectArrayPol(k + 2, 68)),
-                                       PFLeafy, PFExposed, PFProtected, PFRoot)
+                                       EFLeafy, EFExposed, EFProtected, EFRoot)
                             CDI_ED = EggsRiskO.ChronicDose
                             CSS_ED = EggsRiskO.MMChronicDose
 

@@ -417,7 +417,7 @@ Partial Module Main
                 'DAIRY CALCULATIONS
                 If FlagDairy = True Then
 
-                    DairyRes = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
+                    DairyRes = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
                     dairyd = DairyRes.ChronicDose
                     MMDairyDosePM = DairyRes.MMChronicDose
 
@@ -466,7 +466,7 @@ Partial Module Main
                 'POULTRY CALCULATIONS
                 If FlagChicken = True Then
 
-                    PoultryRes = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                    PoultryRes = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
 
                     MMChickenDose = PoultryRes.ChronicDose
                     MMChickenDosePM = PoultryRes.MMChronicDose
@@ -491,7 +491,7 @@ Partial Module Main
                 'EGG CALCULATIONS
                 If FlagEgg = True Then
 
-                    EggsRes = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                    EggsRes = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
 
                     MMEggDose = EggsRes.ChronicDose
                     MMEggDosePM = EggsRes.MMChronicDose
@@ -689,7 +689,7 @@ Partial Module Main
 
                         'DAIRY CALCULATIONS
                         If FlagDairy = True Then
-                            evarDairy = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Dairy, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
+                            evarDairy = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Dairy, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
                             MMDairyDosePM = evarDairy.MMChronicDose
                         End If
 
@@ -701,13 +701,13 @@ Partial Module Main
 
                         'POULTRY CALCULATIONS
                         If FlagChicken = True Then
-                            evarPoultry = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Chick, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            evarPoultry = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Chick, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                             MMChickenDosePM = evarPoultry.MMChronicDose
                         End If
 
                         'EGG CALCULATIONS
                         If FlagEgg = True Then
-                            evarEggs = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Egg, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            evarEggs = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, IntakePercentile, MMIntake.Egg, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                             MMEggDosePM = evarEggs.MMChronicDose
                         End If
 
@@ -1005,7 +1005,7 @@ Partial Module Main
                     'DAIRY CALCULATIONS
                     If FlagDairy = True Then
 
-                        DairyRes = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Dairy, MMIntake.Dairy, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
+                        DairyRes = Dairy.DairyCalc(FlagTier2, ADermalDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Dairy, MMIntake.Dairy, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0.0, DGrazingFraction, HDairy, Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 69)))
                         dairyd = DairyRes.ChronicDose
                         MMDairyDosePM = DairyRes.MMChronicDose
 
@@ -1055,7 +1055,7 @@ Partial Module Main
                     'POULTRY CALCULATIONS
                     If FlagChicken = True Then
 
-                        PoultryRes = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Chick, MMIntake.Chick, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                        PoultryRes = Poultry.PoultryCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Chick, MMIntake.Chick, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(m + 2, 71)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
 
                         MMChickenDose = PoultryRes.ChronicDose
                         MMChickenDosePM = PoultryRes.MMChronicDose
@@ -1080,7 +1080,7 @@ Partial Module Main
                     'EGG CALCULATIONS
                     If FlagEgg = True Then
 
-                        EggsRes = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Egg, MMIntake.Egg, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                        EggsRes = Eggs.EggsCalc(FlagTier2, ASoilDose, AWaterDose, Val(rectArrayPol(m + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15, Deposition, DIntake.Egg, MMIntake.Egg, Val(rectArrayPol(m + 2, 74)), Val(rectArrayPol(m + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(m + 2, 70)), Val(rectArrayPol(m + 2, 65)), Val(rectArrayPol(m + 2, 66)), Val(rectArrayPol(m + 2, 67)), Val(rectArrayPol(m + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
 
                         MMEggDose = EggsRes.ChronicDose
                         MMEggDosePM = EggsRes.MMChronicDose

@@ -142,8 +142,8 @@ Partial Module Main
                             PolStr = "RMP"
                         ElseIf DBRType1 = "LongTerm24HR" Then
                             PolStr = "LongTerm24HR"
-                        ElseIf DBRType1 = "SendentaryPassive8HR" Then
-                            PolStr = "SendentaryPassive8HR"
+                        ElseIf DBRType1 = "SedentaryPassive8HR" Then
+                            PolStr = "SedentaryPassive8HR"
                         ElseIf DBRType1 = "Light8HR" Then
                             PolStr = "Light8HR"
                         ElseIf DBRType1 = "Moderate8HR" Then
@@ -164,7 +164,7 @@ Partial Module Main
                                 ' the first file.
                                 inhs = Inhalation.InhalationCalc(FlagTier2, BackPost, GLCAdjFactor, Val(rectArrayPol(CRi + 2, 3)), RecType, CalcMethod, WorkerEF, PolStr, IntakePercentile, IntakePercentile, FlagFAH3rdTrito16, FlagFAH16to70) 'calculate the inhalation risk
                             Else
-                                inhs = Inhalation.InhalationCalc(FlagTier2, GLCadded, GLCAdjFactor, Val(rectArrayPol(CRi + 2, 3)), RecType, CalcMethod, WorkerEF, DBRType1, IntakePercentile, IntakePercentile, FlagFAH3rdTrito16, FlagFAH16to70) 'calculate the inhalation risk
+                                inhs = Inhalation.InhalationCalc(FlagTier2, GLCadded, GLCAdjFactor, Val(rectArrayPol(CRi + 2, 3)), RecType, CalcMethod, WorkerEF, PolStr, IntakePercentile, IntakePercentile, FlagFAH3rdTrito16, FlagFAH16to70) 'calculate the inhalation risk
                             End If
 
                             InhRisk_T = inhs.Cancer 'Cancer inhalation risk
@@ -200,10 +200,10 @@ Partial Module Main
                             ' Crop risk is the sum of the exposed, leafy, root and protected
                             ' produce results. Each uses its own rectArrayPol column, 66, 65, 68
                             ' and 67.
-                            crops = Crops.ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                            leadafs = Crops.LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
-                            roots = Crops.RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
-                            protecteds = Crops.ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
+                            crops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
+                            leadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                            roots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
+                            protecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
                             CropRisk_T = crops.Cancer + leadafs.Cancer + roots.Cancer + protecteds.Cancer 'returned total crop cancer risk
                             CropRisk_MM = crops.MMCancerDose + leadafs.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                         End If
@@ -215,7 +215,7 @@ Partial Module Main
                         End If
 
                         If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                            dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                            dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                             DairyRisk_T = dairys.Cancer 'dairy total cancer risk
                             DairyRisk_MM = dairys.MMCancerDose 'dariy total cancer risk if modeled mother
                         End If
@@ -227,13 +227,13 @@ Partial Module Main
                         End If
 
                         If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                            poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                             PoultryRisk_T = poultrys.Cancer 'poultry total cancer risk
                             PoultryRisk_MM = poultrys.MMCancerDose 'poultry total cancer risk if modeled mother
                         End If
 
                         If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                            eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                             EggsRisk_T = eggss.Cancer 'egg total cancer risk
                             EggsRisk_MM = eggss.MMCancerDose 'egg total cancer risk if modeled mother
                         End If
@@ -378,10 +378,10 @@ Partial Module Main
                                 End If
 
                                 If FlagCrop = True Then 'Calculate the crop related risks if appropriate
-                                    crops = Crops.ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                                    leadafs = Crops.LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
-                                    roots = Crops.RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
-                                    protecteds = Crops.ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected)
+                                    crops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
+                                    leadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                                    roots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
+                                    protecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected)
                                     CropRisk_MM = crops.MMCancerDose + leadafs.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                                 End If
 
@@ -391,7 +391,7 @@ Partial Module Main
                                 End If
 
                                 If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                                    dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                                    dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                                     DairyRisk_MM = dairys.MMCancerDose
                                 End If
 
@@ -401,12 +401,12 @@ Partial Module Main
                                 End If
 
                                 If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                                    poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                    poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                                     PoultryRisk_MM = poultrys.MMCancerDose
                                 End If
 
                                 If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                                    eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                    eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                                     EggsRisk_MM = eggss.MMCancerDose
                                 End If
 
@@ -551,10 +551,10 @@ Partial Module Main
                             End If
 
                             If FlagCrop = True Then 'Calculate the crop related risks if appropriate
-                                rcrops = Crops.ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                                rleadafs = Crops.LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
-                                rroots = Crops.RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
-                                rprotecteds = Crops.ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
+                                rcrops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
+                                rleadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                                rroots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
+                                rprotecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
                                 CropRisk_T = rcrops.Cancer + rleadafs.Cancer + rroots.Cancer + rprotecteds.Cancer
                                 CropRisk_MM = rcrops.MMCancerDose + rleadafs.MMCancerDose + rroots.MMCancerDose + rprotecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                             End If
@@ -566,7 +566,7 @@ Partial Module Main
                             End If
 
                             If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                                rdairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Dairy, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                                rdairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Dairy, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                                 DairyRisk_T = rdairys.Cancer
                                 DairyRisk_MM = rdairys.MMCancerDose
                             End If
@@ -578,13 +578,13 @@ Partial Module Main
                             End If
 
                             If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                                rpoultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Chick, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                rpoultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Chick, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                                 PoultryRisk_T = rpoultrys.Cancer
                                 PoultryRisk_MM = rpoultrys.MMCancerDose
                             End If
 
                             If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                                reggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Egg, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                reggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Egg, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                                 EggsRisk_T = reggss.Cancer
                                 EggsRisk_MM = reggss.MMCancerDose
                             End If
