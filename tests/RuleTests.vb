@@ -1,0 +1,46 @@
+''' <summary>The rules the cancer jobs rest on, each checked on the inhalation risk of one pollutant at one receptor.</summary>
+Public Class RuleTests
+    Private Shared Function InhalationRisk(conc As Double, ParamArray settings() As String) As Double
+        Dim run = New HraRun(True, settings).Add(HraRun.Pollutant(1, HraRun.InhCpf, 2), {conc}, worker:={conc * 3}).Run()
+        Return HraRun.Num(run.Rows("TCancerRisk.csv")(0), "INH_RISK")
+    End Function
+
+    <Fact>
+    Public Sub StartAgeAndExposureDurationSplitIntoAgeBins()
+        ' 3rd trimester, 0<2, 2<9, 2<16, 16<30 and 16 to 70 years.
+        Dim cases = New Dictionary(Of String, Double()) From {
+            {"-0.25,30", {0.25, 2, 0, 14, 14, 0}}, {"0,70", {0, 2, 0, 14, 0, 54}}, {"5,6", {0, 0, 4, 2, 0, 0}}, {"25,14", {0, 0, 0, 0, 5, 9}}}
+        For Each c In cases
+            Dim input = c.Key.Split(","c)
+            Dim log = New HraRun(True, "RiskScenario/StartAge", input(0), "RiskScenario/ExposureDuration", input(1)).
+                Add(HraRun.Pollutant(1, HraRun.InhCpf, 1), {1.0}).Run().Log()
+            Dim bins = {"3rd Trimester Bin: ", "0<2 Years Bin: ", "2<9 Years Bin: ", "2<16 Years Bin: ", "16<30 Years Bin: ", "16 to 70 Years Bin: "}
+            For i = 0 To 5
+                Assert.Contains(bins(i) & c.Value(i).ToString(Globalization.CultureInfo.InvariantCulture) & Environment.NewLine, log)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub WorkerTakes250DaysOrTheWorkerAdjustmentAndTheWorkerAverageFile()
+        Dim worker = {"RiskScenario/ReceptorType", "Worker", "RiskScenario/StartAge", "16", "RiskScenario/ExposureDuration", "25",
+                      "Pathways/Inhalation/DBRType", "Moderate8HR"}
+        ' High-end moderate 8-hour rate for 16 to 70 years, 25 years in that bin.
+        HraRun.Near(0.5 * 2 * (250 / 365) * 0.000001 / 70 * 230 * 25, InhalationRisk(0.5, worker))
+        Dim adjusted = worker.Concat({"Pathways/Inhalation/UseAdj", "Y", "Pathways/Inhalation/GLCAdjustmentFactor", "4.2",
+                                      "RiskScenario/WorkerExposureFrequency", "245", "USEPOSTFILECAN", "Y"}).ToArray()
+        HraRun.Near(1.5 * 4.2 * 2 * (245 / 365) * 0.000001 / 70 * 230 * 25, InhalationRisk(0.5, adjusted))
+    End Sub
+
+    <Fact>
+    Public Sub MeanTakesTheMeanBreathingRates()
+        HraRun.Near(0.5 * 2 * (350 / 365) * 0.000001 / 70 * (658 * 10 * 2 + 452 * 3 * 14 + 210 * 14),
+                    InhalationRisk(0.5, "RiskScenario/IntakeRatePercentile", "Mean"))
+    End Sub
+
+    <Fact>
+    Public Sub Tier2InhalationRatesReplaceTheDefaults()
+        HraRun.Near(0.5 * 2 * (350 / 365) * 0.000001 / 70 * (200 * 10 * 2 + 400 * 3 * 14 + 500 * 14),
+                    InhalationRisk(0.5, "Tier2On", "Y", "Tier2/Inhalation/IROn", "Y", "Tier2/Inhalation/HighEnd", "100,200,300,400,500,600"))
+    End Sub
+End Class
