@@ -6,7 +6,7 @@
 Public Class HraRun
     Public Const InhCpf = 3, OralCpf = 4, AcuteRel = 5, InhRel = 6, OralRel = 7, Rel8 = 79, Scale = 77
     Public Const AcuteFlag = 9, InhFlag = 23, OralFlag = 37, Flag8 = 80
-    Public Const IMMUN = 2, KIDNEY = 3, REPRO = 5, RESP = 6, EYE = 8, BONE = 9, BLOOD = 11
+    Public Const IMMUN = 2, KIDNEY = 3, RESP = 6, EYE = 8, BONE = 9, BLOOD = 11
 
     ''' <summary>Uptake, transfer, half-life, GRAF, fish, dermal and mother's milk columns of a multipathway pollutant.</summary>
     Public Shared ReadOnly Media As Object() = {65, 0.01, 66, 0.005, 67, 0.002, 68, 0.004, 69, 0.001, 70, 0.02, 71, 0.01,
