@@ -7,14 +7,13 @@ Public Class RuleTests
 
     <Fact>
     Public Sub StartAgeAndExposureDurationSplitIntoAgeBins()
-        ' 3rd trimester, 0<2, 2<9, 2<16, 16<30 and 16 to 70 years.
+        Dim bins = {"3rd Trimester Bin: ", "0<2 Years Bin: ", "2<9 Years Bin: ", "2<16 Years Bin: ", "16<30 Years Bin: ", "16 to 70 Years Bin: "}
         Dim cases = New Dictionary(Of String, Double()) From {
             {"-0.25,30", {0.25, 2, 0, 14, 14, 0}}, {"0,70", {0, 2, 0, 14, 0, 54}}, {"5,6", {0, 0, 4, 2, 0, 0}}, {"25,14", {0, 0, 0, 0, 5, 9}}}
         For Each c In cases
             Dim input = c.Key.Split(","c)
             Dim log = New HraRun(True, "RiskScenario/StartAge", input(0), "RiskScenario/ExposureDuration", input(1)).
                 Add(HraRun.Pollutant(1, HraRun.InhCpf, 1), {1.0}).Run().Log()
-            Dim bins = {"3rd Trimester Bin: ", "0<2 Years Bin: ", "2<9 Years Bin: ", "2<16 Years Bin: ", "16<30 Years Bin: ", "16 to 70 Years Bin: "}
             For i = 0 To 5
                 Assert.Contains(bins(i) & c.Value(i).ToString(Globalization.CultureInfo.InvariantCulture) & Environment.NewLine, log)
             Next
