@@ -86,8 +86,8 @@ Module Beef
             End Select
 
             If Tier2 = True Then
-                ' If the element is absent, Item returns Nothing and the access throws, ending in
-                ' the zero result.
+                ' If the element is absent, Item returns Nothing and the access throws, ending the
+                ' run with an error.
                 If xmlTier2(0).Item("BDIROn").InnerText = "Y" Then
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -95,7 +95,7 @@ Module Beef
                             Dim words As List(Of String) = New List(Of String)(tempCurrent.Split(New Char() {","c}))
                             ' Option Strict Off converts each text value to Single using the
                             ' current culture. A list with fewer than six values throws and ends
-                            ' in the zero result.
+                            ' the run with an error.
                             Iwater = words.Item(0)
                             Ifeed = words.Item(1)
                             Isoil = words.Item(2)
@@ -134,7 +134,7 @@ Module Beef
             TrSs = 25550       '(water and beef)
             If Tier2 = True Then
                 If xmlTier2(0).Item("Soil").Item("TfOn").InnerText = "Y" Then
-                    ' Text that is not an integer throws here and gives the zero result.
+                    ' Text that is not an integer throws here and ends the run with an error.
                     TrSs = xmlTier2(0).Item("Soil").Item("Tf").InnerText
                 End If
             End If
@@ -215,11 +215,8 @@ Module Beef
 
             Return result
         Catch ex As Exception
-            result.Cancer = 0
-            result.ChronicDose = 0
-            result.MMCancerDose = 0
-            result.MMChronicDose = 0
-            Return result
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
 End Module

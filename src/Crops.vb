@@ -2,9 +2,9 @@ Module Crops
 
     ''' <summary>
     ''' Shared steps: choose intake rates, apply Tier 2 overrides, build the decayed soil term, add
-    ''' the direct-deposition term, then scale to doses and cancer risk. Any exception sets all four
-    ''' outputs to 0, including a missing XML node (the System.Xml indexer returns Nothing) or an
-    ''' unparsable number, so a zero result cannot be told apart from a failed run.
+    ''' the direct-deposition term, then scale to doses and cancer risk. Any exception, including a
+    ''' missing XML node (the System.Xml indexer returns Nothing) or an unparsable number, is passed
+    ''' on to the caller.
     ''' </summary>
     Public Function ExposedCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal CPF As Single, ByVal RecType As String, _
                                 ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
@@ -53,9 +53,9 @@ Module Crops
             If Tier2 = True Then 'This makes sure that the tier 2 class has been instantiated and is running
 
                 ' Each Tier 2 string must hold at least six comma-separated numbers in the order
-                ' a16, lo, as, a3, o16, o30. Fewer entries or a non-numeric entry throws into the
-                ' Catch, and all four results come back as 0. CSng reads the text with the current
-                ' culture's decimal separator.
+                ' a16, lo, as, a3, o16, o30. Fewer entries or a non-numeric entry throws, and the
+                ' run ends with an error. CSng reads the text with the current culture's decimal
+                ' separator.
                 If xmlTier2(0)("CropIROn").InnerText = "Y" Then 'Checks for default or not via UI for infant exposure
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -190,11 +190,8 @@ Module Crops
             Return TotalRisk
 
         Catch ex As Exception
-            TotalRisk.Cancer = 0
-            TotalRisk.ChronicDose = 0
-            TotalRisk.MMCancerDose = 0
-            TotalRisk.MMChronicDose = 0
-            Return TotalRisk
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -247,7 +244,7 @@ Module Crops
             If Tier2 = True Then 'This makes sure that the tier 2 class has been instantiated and is running
 
                 ' Needs at least six comma-separated numbers in the order a16, lo, as, a3, o16,
-                ' o30. Anything shorter or non-numeric sets all results to 0 through the Catch.
+                ' o30. Anything shorter or non-numeric throws and ends the run with an error.
                 If xmlTier2(0)("CropIROn").InnerText = "Y" Then 'Checks for default or not via UI for infant exposure
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -358,11 +355,8 @@ Module Crops
             Return TotalRisk
 
         Catch ex As Exception
-            TotalRisk.Cancer = 0
-            TotalRisk.ChronicDose = 0
-            TotalRisk.MMCancerDose = 0
-            TotalRisk.MMChronicDose = 0
-            Return TotalRisk
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -412,7 +406,7 @@ Module Crops
             If Tier2 = True Then 'This makes sure that the tier 2 class has been instantiated and is running
 
                 ' Needs at least six comma-separated numbers in the order a16, lo, as, a3, o16,
-                ' o30. Anything shorter or non-numeric sets all results to 0 through the Catch.
+                ' o30. Anything shorter or non-numeric throws and ends the run with an error.
                 If xmlTier2(0)("CropIROn").InnerText = "Y" Then 'Checks for default or not via UI for infant exposure
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -520,11 +514,8 @@ Module Crops
             Return TotalRisk
 
         Catch ex As Exception
-            TotalRisk.Cancer = 0
-            TotalRisk.ChronicDose = 0
-            TotalRisk.MMCancerDose = 0
-            TotalRisk.MMChronicDose = 0
-            Return TotalRisk
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -574,7 +565,7 @@ Module Crops
             If Tier2 = True Then 'This makes sure that the tier 2 class has been instantiated and is running
 
                 ' Needs at least six comma-separated numbers in the order a16, lo, as, a3, o16,
-                ' o30. Anything shorter or non-numeric sets all results to 0 through the Catch.
+                ' o30. Anything shorter or non-numeric throws and ends the run with an error.
                 If xmlTier2(0)("CropIROn").InnerText = "Y" Then 'Checks for default or not via UI for infant exposure
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -682,11 +673,8 @@ Module Crops
             Return TotalRisk
 
         Catch ex As Exception
-            TotalRisk.Cancer = 0
-            TotalRisk.ChronicDose = 0
-            TotalRisk.MMCancerDose = 0
-            TotalRisk.MMChronicDose = 0
-            Return TotalRisk
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
 End Module

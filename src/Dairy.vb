@@ -1,15 +1,14 @@
 Imports System.Math
 
 ''' <summary>
-''' Every exit from DairyCalc returns a DairyRisk whose four fields are never NaN. A NaN or any
-''' exception ends as 0.
+''' Every DairyRisk that DairyCalc returns has four fields that are never NaN. A NaN ends as 0,
+''' and an exception is passed on to the caller.
 ''' </summary>
 Module Dairy
 
     ''' <summary>
-    ''' Tier2 reads override values from xmlTier2(0). A missing node or a non-numeric value throws
-    ''' into the Catch, which zeroes all four outputs, so a zero result can also mean the
-    ''' calculation failed.
+    ''' Tier2 reads override values from xmlTier2(0). A missing node or a non-numeric value throws,
+    ''' and the run ends with an error.
     ''' </summary>
     Function DairyCalc(ByVal Tier2 As Boolean, ByVal pastConc As Double, ByVal waterConc As Double, ByVal CPF As Single, ByVal RecType As String, _
                        ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
@@ -99,7 +98,7 @@ Module Dairy
 
                 ' The string needs at least six comma-separated values, in the order of the six
                 ' variables. Each token converts implicitly to Single, and too few tokens or a
-                ' non-numeric token throws into the Catch.
+                ' non-numeric token throws.
                 If xmlTier2(0).Item("BDIROn").InnerText = "Y" Then
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -243,11 +242,8 @@ Module Dairy
 
             Return OutcomeDairy
         Catch ex As Exception
-            OutcomeDairy.Cancer = 0
-            OutcomeDairy.ChronicDose = 0
-            OutcomeDairy.MMCancerDose = 0
-            OutcomeDairy.MMChronicDose = 0
-            Return OutcomeDairy
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
 

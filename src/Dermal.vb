@@ -1,8 +1,8 @@
 Imports System.Math
 
 ''' <summary>
-''' Every exit from DermalCalc returns a DermalRisk whose four fields are never NaN. A NaN or any
-''' exception ends as 0.
+''' Every DermalRisk that DermalCalc returns has four fields that are never NaN. A NaN ends as 0,
+''' and an exception is passed on to the caller.
 ''' </summary>
 Module Dermal
     ''' <summary>
@@ -153,7 +153,7 @@ Module Dermal
 
                 ' The Dermal TfOn flag gates these overrides. The string needs at least six
                 ' comma-separated values, in the order of the six variables. A missing node or a
-                ' non-numeric token throws into the Catch.
+                ' non-numeric token throws.
                 If xmlTier2(0).Item("Dermal").Item("TfOn").InnerText = "Y" Then
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -216,22 +216,22 @@ Module Dermal
             Dose16to30 = PRM2 * fer * ABS * 0.000000001 / 365
             Dose16to70 = PRM3 * fer * ABS * 0.000000001 / 365
             ' Workers get only the unweighted adult chronic term. Residents get the 2/70, 14/70,
-            ' 54/70 split, which sums to 1. Both divide by 350 rather than 365.
+            ' 54/70 split, which sums to 1. Both divide by SABT, 350 unless Tier 2 sets EF.
             If RecType = "Worker" Then
                 ChronicDose0to2 = 0 'child
                 ChronicDose2to16 = 0 'child
-                ChronicDose16to70 = PRM3 * fer * ABS * 0.000000001 / 350 'adult
+                ChronicDose16to70 = PRM3 * fer * ABS * 0.000000001 / SABT 'adult
             Else
-                ChronicDose0to2 = DGM1 * fer * ABS * 2 / 70 * 0.000000001 / 350 'child
-                ChronicDose2to16 = PRM1 * fer * ABS * 14 / 70 * 0.000000001 / 350 'child
-                ChronicDose16to70 = PRM3 * fer * ABS * 54 / 70 * 0.000000001 / 350 'adult
+                ChronicDose0to2 = DGM1 * fer * ABS * 2 / 70 * 0.000000001 / SABT 'child
+                ChronicDose2to16 = PRM1 * fer * ABS * 14 / 70 * 0.000000001 / SABT 'child
+                ChronicDose16to70 = PRM3 * fer * ABS * 54 / 70 * 0.000000001 / SABT 'adult
             End If
 
             'Calculate Multimedia Dermal Dose
             MM1C = SEC1CentralC * fer * ABS * 0.000000001 / 365
-            ' Example: SEC1CentralC 2600, fer 1000 and ABS 0.1 give 2.6e-4/350 ≈ 7.4e-7, against
-            ' MM1C ≈ 7.1e-7 with /365.
-            SECC1 = SEC1CentralC * fer * ABS * 0.000000001 / 350
+            ' Example: SEC1CentralC 2600, fer 1000 and ABS 0.1 give 2.6e-4/350 ≈ 7.4e-7 at the
+            ' default SABT, against MM1C ≈ 7.1e-7 with /365.
+            SECC1 = SEC1CentralC * fer * ABS * 0.000000001 / SABT
 
             ' The age multipliers are 10 for the third trimester and 0–2, 3 for 2–9 and 2–16, and
             ' 1 for adults. Each is scaled by its ged value over 70.
@@ -263,12 +263,8 @@ Module Dermal
 
             Return OutcomeDermal
         Catch ex As Exception
-            ' Any exception, such as a missing XML node or a bad token, zeroes all four outputs.
-            OutcomeDermal.Cancer = 0
-            OutcomeDermal.ChronicDose = 0
-            OutcomeDermal.MMCancerDose = 0
-            OutcomeDermal.MMChronicDose = 0
-            Return OutcomeDermal
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
 

@@ -1,14 +1,14 @@
 Imports System.Math
 
 ''' <summary>
-''' Every exit from EggsCalc returns an EggsRisk whose four fields are never NaN. A NaN or any
-''' exception ends as 0.
+''' Every EggsRisk that EggsCalc returns has four fields that are never NaN. A NaN ends as 0,
+''' and an exception is passed on to the caller.
 ''' </summary>
 Module Eggs
 
     ''' <summary>
     ''' WorkerEF is rounded to the Integer ED. Tier2 values come from xmlTier2(0), and any missing
-    ''' node or non-numeric value ends in the Catch with all outputs 0.
+    ''' node or non-numeric value throws and ends the run with an error.
     ''' </summary>
     Function EggsCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal waterConc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
                       ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single, ByVal SA As Single, ByVal WV As Single, ByVal VC As Single, ByVal FSW As Single, ByVal LFeed As Single, ByVal LSoil As Single, ByVal L As Single, ByVal Tco As Single, ByVal UF2Leafy As Single, _
@@ -102,7 +102,7 @@ Module Eggs
 
                 ' PCEIROn gates these overrides. The string needs at least six comma-separated
                 ' values, in the order of the six variables. Too few tokens or a non-numeric token
-                ' throws into the Catch.
+                ' throws.
                 If xmlTier2(0).Item("PCEIROn").InnerText = "Y" Then
                     Select Case IntakePercentile
                         Case "HighEnd"
@@ -269,12 +269,8 @@ Module Eggs
             Return OutcomeEggs
 
         Catch ex As Exception
-            ' Any exception, such as a missing XML node or a bad token, zeroes all four outputs.
-            OutcomeEggs.Cancer = 0
-            OutcomeEggs.ChronicDose = 0
-            OutcomeEggs.MMCancerDose = 0
-            OutcomeEggs.MMChronicDose = 0
-            Return OutcomeEggs
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
     End Function
 

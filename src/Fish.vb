@@ -83,7 +83,7 @@ Module Fish
                             HEIR = [Global].xmlTier2(0).Item("Fish")("HighEnd").InnerText
                             ' The override needs at least six comma-separated numbers in the order
                             ' 3rd trimester, 0-2, 2-9, 2-16, 16-30, 16-70. Fewer or non-numeric
-                            ' entries throw, and the whole result becomes zero. Text converts to
+                            ' entries throw, and the run ends with an error. Text converts to
                             ' Single using the current culture.
                             RSHEIR = HEIR.Split(CChar(",")).ToList()
                             IRI = RSHEIR.Item(0)
@@ -184,13 +184,8 @@ Module Fish
             Return HRA
 
         Catch ex As Exception
-            ' Any failure, such as a malformed override, returns zeros, so a zero result can also
-            ' mean the inputs could not be read.
-            HRA.Cancer = 0
-            HRA.ChronicDose = 0
-            HRA.MMCancerDose = 0
-            HRA.MMChronicDose = 0
-            Return HRA
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

@@ -15,12 +15,12 @@ Public Class [Global]
     Public Shared xmlRiskScenario As System.Xml.XmlNodeList
     ''' <summary>
     ''' InhalationCalc reads xmlPathways(0) on every call, not only in Tier 2; a missing element
-    ''' throws, and the results come back as zeros.
+    ''' throws, and the run ends with an error.
     ''' </summary>
     Public Shared xmlPathways As System.Xml.XmlNodeList
     ''' <summary>
     ''' Read as xmlTier2(0) only when Tier2 is True; an empty list or a missing child element
-    ''' throws, and both calculations then return zeros.
+    ''' throws, and the run ends with an error.
     ''' </summary>
     Public Shared xmlTier2 As System.Xml.XmlNodeList
     Public Shared xmlAppend As System.Xml.XmlNodeList

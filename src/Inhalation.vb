@@ -233,8 +233,8 @@ Module Inhalation
                 If [Global].xmlTier2(0).Item("Inhalation")("IROn").InnerText = "Y" Then
                     ' Each list needs at least six comma-separated numbers in the order 3rd
                     ' trimester, 0-2, 2-9, 2-16, 16-30, 16-70. Fewer or non-numeric entries throw,
-                    ' and all results become 0. Conversion here uses the current culture, unlike
-                    ' Val above.
+                    ' and the run ends with an error. Conversion here uses the current culture,
+                    ' unlike Val above.
                     Select Case IntakePercentile          'Select inhalation intake rate
                         Case "HighEnd"
                             Dim HEIR As String
@@ -335,14 +335,8 @@ Module Inhalation
             InhalationCalc = LHR
 
         Catch ex As Exception
-
-            ' Any failure returns zeros, so a zero result can also mean the settings could not be
-            ' read.
-            LHR.Cancer = 0
-            LHR.MMCancerDose = 0
-            LHR.MMChronicDose = 0
-
-            InhalationCalc = LHR
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

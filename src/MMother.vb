@@ -1,8 +1,8 @@
 Module MMother
     ''' <summary>
-    ''' Returns the mother's milk cancer risk. It returns 0 when any step throws or the result is
-    ''' NaN. An IntakePercentile other than HighEnd or Mean leaves DailyIntake at 0, so the result
-    ''' is 0.
+    ''' Returns the mother's milk cancer risk. It returns 0 when the result is NaN, and passes an
+    ''' exception on to the caller. An IntakePercentile other than HighEnd or Mean leaves
+    ''' DailyIntake at 0, so the result is 0.
     ''' </summary>
     Function MMotherCancerCalc(ByVal Tier2 As Boolean, ByVal CPF As Single, ByVal CalcType As String, ByVal IntakePercentile As String, _
                           ByVal TcoInh As Single, ByVal TcoOral As Single, ByVal MMInhDose As Double, ByVal MMOralDose As Double) As Double
@@ -24,7 +24,7 @@ Module MMother
             End Select
             ' Under Tier 2, with TfOn set to Y, the first comma-separated value of the matching
             ' MothersMilk node replaces the default rate. Text that does not convert to a number
-            ' throws, and the result is 0.
+            ' throws, and the run ends with an error.
             If Tier2 = True Then
                 If xmlTier2(0)("MothersMilk")("TfOn").InnerText = "Y" Then
                     Select Case IntakePercentile
@@ -52,7 +52,8 @@ Module MMother
             End If
             CancerResults = CancerMMINHFB
         Catch ex As Exception
-            CancerResults = 0
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
         Return CancerResults
@@ -110,7 +111,8 @@ Module MMother
 
 
         Catch ex As Exception
-            CancerResults = 0
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
 

@@ -27,7 +27,7 @@ Partial Module Main
         If StartAge >= 2 Then
             ged0to2 = 0
         Else
-            If TotalED >= 2 Then
+            If Max(StartAge, 0) + TotalED >= 2 Then
                 If StartAge < 2 Then
                     If StartAge < 0 Then
                         ged0to2 = 2
@@ -101,10 +101,10 @@ Partial Module Main
         Else
             ' When more than 14 years remain at this point, 16<30 gets nothing and all of them go
             ' to the 16 to 70 bin. For a start age from 16 up to 30, this bin is capped at 30 -
-            ' StartAge once TotalED reaches 14.
+            ' StartAge once the exposure reaches age 30.
             If TotalED - useage <= 14 Then
                 If StartAge >= 16 And StartAge < 30 Then
-                    If TotalED >= 14 Then
+                    If StartAge + TotalED >= 30 Then
                         ged16to30 = 30 - StartAge
                     Else
                         ged16to30 = TotalED

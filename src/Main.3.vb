@@ -342,9 +342,9 @@ Partial Module Main
         If SrcName <> "All" Then
             sboutlog.AppendLine("Acute risk total by receptor and source saved to: " & OutputPath & "\" & Title & "NCAcuteRiskSumByRecBySrc.csv")
 
-        Else
+        ElseIf Not TAppend Then
             ' For "All", the by-source file was opened, which creates it, but nothing was written
-            ' to it, so it is removed.
+            ' to it, so it is removed unless it holds the rows of earlier runs.
             File.Delete(OutputPath & "\" & Title & "NCAcuteRiskSumByRecBySrc.csv")
         End If
 

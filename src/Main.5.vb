@@ -340,8 +340,9 @@ Partial Module Main
             If SrcName <> "All" Then
                 sboutlog.AppendLine("Chronic 8-hr risk total by receptor and source saved to: " & OutputPath & "\" _
                                 & Title & "NCChronic8HrRiskSumByRecBySrc.csv")
-            Else
-                ' When every source is run together, there is no per-source breakdown to keep.
+            ElseIf Not TAppend Then
+                ' When every source is run together, there is no per-source breakdown to keep,
+                ' unless the file is appended to and holds the rows of earlier runs.
                 File.Delete(OutputPath & "\" & Title & "NCChronic8HrRiskSumByRecBySrc.csv")
             End If
 

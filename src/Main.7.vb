@@ -1343,9 +1343,9 @@ Partial Module Main
         sboutlog.AppendLine("Chronic risk total by receptor saved to: " & OutputPath & "\" & Title & "NCChronicRiskSumByRec.csv")
         If SrcName <> "All" Then
             sboutlog.AppendLine("Chronic risk total by receptor and source saved to: " & OutputPath & "\" & Title & "NCChronicRiskSumByRecBySrc.csv")
-        Else
-            ' No rows are written to the by-source file for all sources, so it is removed. This
-            ' happens whatever TAppend is.
+        ElseIf Not TAppend Then
+            ' No rows are written to the by-source file for all sources, so it is removed unless
+            ' it is appended to and keeps the rows of earlier runs.
             System.IO.File.Delete(OutputPath & "\" & Title & "NCChronicRiskSumByRecBySrc.csv")
         End If
     End Sub

@@ -750,9 +750,9 @@ Partial Module Main
             sboutlog.AppendLine("Cancer risk total by receptor saved to: " & OutputPath & "\" & Title & "CancerRiskSumByRec.csv")  'write to the log file
             If SrcName <> "All" Then
                 sboutlog.AppendLine("Cancer risk total by receptor and source saved to: " & OutputPath & "\" & Title & "CancerRiskSumByRecBySrc.csv")  'write to the log file
-            Else
+            ElseIf Not TAppend Then
                 ' For All there is no source column to fill, so the by-source file created above
-                ' is removed.
+                ' is removed, unless it is appended to and holds the rows of earlier runs.
                 File.Delete(OutputPath & "\" & Title & "CancerRiskSumByRecBySrc.csv")
             End If
         Catch ex As Exception 'error handling

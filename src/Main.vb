@@ -154,29 +154,43 @@ Friend Module Main
                 LoadInputFile(InputFile)
             Else
                 Console.WriteLine("No file found")
+                Err1 = True
             End If
 
-            ' The success line depends only on Err1. When no argument is given, it is still
-            ' written.
+            ' The success line depends only on Err1, and an error ends the process with exit
+            ' code 1.
             If Not Err1 Then
                 outlog = "HRA ran successfully"
                 sboutlog.AppendLine(outlog)
+            Else
+                Environment.ExitCode = 1
             End If
 
-            Using sw As New StreamWriter(OutputPath & "\" & Title & "Output.txt")
-                sw.Write(sboutlog.ToString())
-            End Using
+            ' With no input file there is no output folder, and so no log.
+            If OutputPath <> "" Then
+                Using sw As New StreamWriter(OutputPath & "\" & Title & "Output.txt")
+                    sw.Write(sboutlog.ToString())
+                End Using
+            End If
         Catch ex As Exception
             ' Any exception raised while loading or during the first write ends up here and gets
-            ' the same message. Lines already logged are kept ahead of it.
+            ' the same message, followed by the exception's own. Lines already logged are kept
+            ' ahead of it.
             Console.WriteLine("Error Reading Input File")
             outlog = "Error Reading Input File"
             sboutlog.AppendLine(outlog)
-            ' This write sits outside any handler, so if it throws, the exception is not caught
-            ' here.
-            Using sw As New StreamWriter(OutputPath & "\" & Title & "Output.txt")
-                sw.Write(sboutlog.ToString())
-            End Using
+            sboutlog.AppendLine(ex.Message)
+            Environment.ExitCode = 1
+            ' Before the output folder is read, or when it cannot be written, the console message
+            ' is the only report.
+            Try
+                If OutputPath <> "" Then
+                    Using sw As New StreamWriter(OutputPath & "\" & Title & "Output.txt")
+                        sw.Write(sboutlog.ToString())
+                    End Using
+                End If
+            Catch
+            End Try
         End Try
     End Sub
 End Module

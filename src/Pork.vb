@@ -5,8 +5,8 @@ Module Pork
 
     ''' <summary>
     ''' Returns the pork cancer risk, the chronic dose and the two mother's milk doses. Any
-    ''' exception, such as a Tier 2 Pig list with fewer than six values or non-numeric text, sets
-    ''' all four results to 0. Each NaN result is also reset to 0.
+    ''' exception, such as a Tier 2 Pig list with fewer than six values or non-numeric text, is
+    ''' passed on to the caller. Each NaN result is reset to 0.
     ''' </summary>
     Function PorkCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal waterConc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, ByVal IntakePercentile As String, _
                      ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single, ByVal SA As Single, ByVal WV As Single, ByVal VC As Single, ByVal FSW As Single, _
@@ -221,11 +221,8 @@ Module Pork
             End If
             PorkCalc = PorkResults
         Catch ex As Exception
-            PorkResults.Cancer = 0
-            PorkResults.ChronicDose = 0
-            PorkResults.MMCancerDose = 0
-            PorkResults.MMChronicDose = 0
-            PorkCalc = PorkResults
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

@@ -1,8 +1,8 @@
 Module Poultry
 
     ''' <summary>
-    ''' Returns cancer risk, chronic dose and breast-milk doses for the food-chain pathway. Any
-    ''' exception or NaN total yields zeros, which look the same as zero risk.
+    ''' Returns cancer risk, chronic dose and breast-milk doses for the food-chain pathway. A NaN
+    ''' total yields zero, and an exception is passed on to the caller.
     ''' </summary>
     Public Function PoultryCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal waterConc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single, ByVal SA As Single, ByVal WV As Single, ByVal VC As Single, ByVal FSW As Single, ByVal LFeed As Single, ByVal LSoil As Single, ByVal L As Single, ByVal Tco As Single, ByVal UF2Leafy As Single, ByVal UF2Exposed As Single, ByVal UF2Protected As Single, ByVal UF2Root As Single, ByVal FLeafy As Single, ByVal FExposed As Single, ByVal FProtected As Single, ByVal FRoot As Single) As PoultryRisk
         ' Default exposure days per year. Worker receptors use WorkerEF instead, and the settings
@@ -77,7 +77,7 @@ Module Poultry
                     Select Case IntakePercentile
                         Case "HighEnd"
                             ' The list must hold at least six comma-separated numbers. Fewer or
-                            ' non-numeric entries throw, and the catch returns zeros. Commas
+                            ' non-numeric entries throw, and the run ends with an error. Commas
                             ' cannot serve as decimal separators.
                             Tier2arr = xmlTier2(0)("Chicken").Item("HighEnd").InnerText.Split(",")
                             IntakeChicken = Tier2arr(0)
@@ -112,7 +112,7 @@ Module Poultry
 
                 'EF
                 If xmlTier2(0)("EFOn").InnerText = "Y" Then
-                    ' A non-numeric EF throws and zeroes the whole result.
+                    ' A non-numeric EF throws and ends the run with an error.
                     EFO = CInt(xmlTier2(0)("EF").InnerText)
                 End If
 
@@ -252,15 +252,8 @@ Module Poultry
             Return poultryResults
 
         Catch ex As Exception
-            ' Every exception returns an all-zero result rather than propagating.
-            Dim poultryResults As New PoultryRisk
-            poultryResults.Cancer = 0
-            poultryResults.ChronicDose = 0
-            poultryResults.MMCancerDose = 0
-            poultryResults.MMChronicDose = 0
-
-            Return poultryResults
-
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

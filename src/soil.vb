@@ -1,7 +1,7 @@
 Module Soil
 
     ''' <summary>
-    ''' Soil ingestion risk. It uses the same result layout and zero-on-failure rule as the poultry
+    ''' Soil ingestion risk. It uses the same result layout and error rule as the poultry
     ''' calculation, but scales by 0.000000001.
     ''' </summary>
     Public Function SoilCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single) As SoilRisk
@@ -38,7 +38,9 @@ Module Soil
             End If
 
 
-            ' Matching is exact. An unknown percentile leaves all intakes at zero.
+            ' Matching is exact. An unknown percentile leaves all intakes at zero. In the Tier 2
+            ' list's order (3rd trimester, 0-2, 2-9, 2-16, 16-30, 16-70), IntakeSoil2to16 holds the
+            ' 2-9 rate and IntakeSoil2to9 the 2-16 rate, and the sums below use them so.
             Select Case IntakePercentile
                 Case "HighEnd"
                     IntakeSoilChrAvg = 3
@@ -71,7 +73,7 @@ Module Soil
                     Select Case IntakePercentile
                         Case "HighEnd"
                             ' Needs six comma-separated numbers. Missing or non-numeric entries
-                            ' throw, and the catch returns zeros.
+                            ' throw, and the run ends with an error.
                             Tier2arr = xmlTier2(0)("Soil").Item("HighEnd").InnerText.Split(",")
                             IntakeSoilChrAvg = Tier2arr(0)
                             IntakeSoil0to2 = Tier2arr(1)
@@ -106,7 +108,7 @@ Module Soil
                 If (xmlTier2(0)("EFOn").InnerText = "Y") Then
 
                     ' This is an implicit string-to-Integer conversion, so non-numeric text throws
-                    ' and zeroes the result.
+                    ' and ends the run with an error.
                     EFO = xmlTier2(0)("EF").InnerText
 
                 End If
@@ -199,15 +201,8 @@ Module Soil
             Return soilResults
 
         Catch ex As Exception
-            ' Any exception yields an all-zero result, which reads as zero risk.
-            Dim soilResults As New SoilRisk
-            soilResults.Cancer = 0
-            soilResults.ChronicDose = 0
-            soilResults.MMCancerDose = 0
-            soilResults.MMChronicDose = 0
-
-            Return soilResults
-
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

@@ -2,7 +2,7 @@ Module Water
 
     ''' <summary>
     ''' Drinking-water risk from deposition. It returns the same four results and follows the same
-    ''' zero-on-failure rule as the soil and poultry calculations.
+    ''' error rule as the soil and poultry calculations.
     ''' </summary>
     Public Function WaterCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal DepRate As Single, ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal SA As Single, ByVal WV As Single, ByVal VC As Single, ByVal Fdw As Single) As WaterRisk
 
@@ -33,7 +33,9 @@ Module Water
             End If
 
 
-            ' Matching is exact. An unknown percentile leaves every intake at zero.
+            ' Matching is exact. An unknown percentile leaves every intake at zero. The six rates
+            ' are, in order, those of the 3rd trimester, 0-2, 2-9, 2-16, 16-30 and 16-70, as in the
+            ' Tier 2 list, so most names are one band off; the sums below use each for its band.
             Select Case IntakePercentile
                 Case "HighEnd"
                     IntakeWaterChAvg = 47
@@ -68,7 +70,7 @@ Module Water
                     Select Case IntakePercentile
                         Case "HighEnd"
                             ' Needs six comma-separated numbers. Too few or non-numeric entries
-                            ' throw, and the result becomes all zeros.
+                            ' throw, and the run ends with an error.
                             Tier2arr = xmlTier2(0)("Water").Item("HighEnd").InnerText.Split(",")
                             IntakeWaterChAvg = Tier2arr(0)
                             IntakeWater3rdTrimester = Tier2arr(1)
@@ -164,15 +166,8 @@ Module Water
             Return waterResults
 
         Catch ex As Exception
-            ' Any exception yields zeros, so a failure reads as zero risk.
-            Dim waterResults As New WaterRisk
-            waterResults.Cancer = 0
-            waterResults.ChronicDose = 0
-            waterResults.MMCancerDose = 0
-            waterResults.MMChronicDose = 0
-
-            Return waterResults
-
+            ' A missing or malformed Tier 2 setting ends the run with an error, not a zero result.
+            Throw
         End Try
 
     End Function

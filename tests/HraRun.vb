@@ -53,16 +53,21 @@ Public Class HraRun
                     <Leafy>0.25</Leafy><Exposed>0.25</Exposed><Protected>0.25</Protected><Root>0.25</Root></Egg>
             </Pathways>
             <Tier2>
-                <WhatWasChanged>NA</WhatWasChanged><EFOn>N</EFOn><EF>350</EF>
+                <WhatWasChanged>NA</WhatWasChanged><EFOn>N</EFOn><EF>350</EF><CropIROn>N</CropIROn><BDIROn>N</BDIROn><PCEIROn>N</PCEIROn>
                 <Inhalation><IROn>N</IROn><HighEnd>0,0,0,0,0,0</HighEnd><Mean>0,0,0,0,0,0</Mean><FAHOn>N</FAHOn><FAH>1,1,1,1,1,1</FAH></Inhalation>
             </Tier2>
         </HRAInput>
     Public Console As String
+    Public ExitCode As Integer
     Private ReadOnly Pollutants As New List(Of String)
     Private ReadOnly Glcs As New List(Of String)
 
     Public Sub New(aermod As Boolean, ParamArray settings() As String)
         Directory.CreateDirectory(Path.Combine(Folder, "out"))
+        For Each name In {"Soil", "Dermal", "Water", "Fish", "MothersMilk", "Exposed", "Leafy", "Root", "Protected", "Beef", "Dairy", "Pig", "Chicken", "Egg"}
+            Input.Element("Tier2").Add(New XElement(name, New XElement("IROn", "N"), New XElement("TfOn", "N"), New XElement("Tf", "25550"),
+                                                    New XElement("HighEnd", "1,1,1,1,1,1"), New XElement("Mean", "1,1,1,1,1,1")))
+        Next
         [Set]("AERMODMode", If(aermod, "Y", "N"))
         [Set](settings)
     End Sub
@@ -118,17 +123,18 @@ Public Class HraRun
         Return Me
     End Function
 
-    Public Function Run() As HraRun
+    Public Function Run(Optional arguments As String = "input.xml") As HraRun
         [Set]("PollutantNum", Pollutants.Count.ToString())
         File.WriteAllLines(Path.Combine(Folder, "pollutants.csv"), Enumerable.Repeat(String.Join(",", Enumerable.Repeat("H", 97)), 2).Concat(Pollutants))
         File.WriteAllLines(Path.Combine(Folder, "glc.csv"), Glcs)
         Input.Save(Path.Combine(Folder, "input.xml"))
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HRACalc.exe") & """ input.xml") With {
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HRACalc.exe") & """ " & arguments) With {
             .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(start)
             Console = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
+            ExitCode = p.ExitCode
         End Using
         Return Me
     End Function

@@ -9,5 +9,13 @@ Public Class StartTests
         Assert.Contains("Calculation Method: Mean", log)
         Assert.Contains("Daily breathing rate: RMP", log)
         Assert.EndsWith("HRA ran successfully" & Environment.NewLine, log)
+        Assert.Equal(0, run.ExitCode)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutAnInputFileTheRunEndsWithAnError()
+        Dim run = New HraRun(True).Run("")
+        Assert.Contains("No file found", run.Console)
+        Assert.Equal(1, run.ExitCode)
     End Sub
 End Class
