@@ -177,6 +177,7 @@ Friend Module Main
             ' the same message, followed by the exception's own. Lines already logged are kept
             ' ahead of it.
             Console.WriteLine("Error Reading Input File")
+            Console.WriteLine(ex.Message)
             outlog = "Error Reading Input File"
             sboutlog.AppendLine(outlog)
             sboutlog.AppendLine(ex.Message)
