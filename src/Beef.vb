@@ -14,21 +14,21 @@ Module Beef
         Dim soilIngToday As Double
         Dim Csoil As Double
         Dim CCF As Double
-        Dim mewKFsoil As Double          'mew*KF
-        Dim tempCSS As Double
-        Dim CDdw As Double
-        Dim CSsdw As Double
-        Dim CSsiW As Double
-        Dim CPsdw As Double
-        Dim CPsiW As Double
-        Dim CSW As Double
-        Dim Iwater As Single
-        Dim Ifeed As Single
-        Dim Isoil As Single
-        Dim Iveg As Single
-        Dim Ifruit As Single
-        Dim meatKB As Single
-        Dim milkKP As Single             'kp
+        Dim LambdaS As Double
+        Dim IntCum As Double
+        Dim DailyDep As Double
+        Dim SoilConc As Double
+        Dim SoilUptake As Double
+        Dim CropDeposition As Double
+        Dim ConcPasture As Double
+        Dim ConcWater As Double
+        Dim IR3rdTri As Single
+        Dim IR0to2 As Single
+        Dim IR2to9 As Single
+        Dim IR2to16 As Single
+        Dim IR16to30 As Single
+        Dim IR16to70 As Single
+        Dim MMIntakeRate As Single
         Dim CD3rdTrim As Double
         Dim CD0to2 As Double
         Dim CD2to9 As Double
@@ -46,7 +46,7 @@ Module Beef
         Dim Cp2to16 As Double
         Dim Cp16to30 As Double
         Dim Cp16to70 As Double
-        Dim TrSs As Integer
+        Dim TotalF As Integer
         Dim Rtw As Single = 45           'kg/d     (beef specific)
         Dim DWiw As Single = 9           'kg/d     (beef specific)
         Dim Ss As Single = 0
@@ -63,26 +63,26 @@ Module Beef
             ' out 0 without an error.
             Select Case IntakePercentile
                 Case "HighEnd"
-                    Iwater = 4.8
-                    Ifeed = 11.3
-                    Isoil = 8.6
-                    Iveg = 4.8
-                    Ifruit = 4.8
-                    meatKB = 4.4
+                    IR3rdTri = 4.8
+                    IR0to2 = 11.3
+                    IR2to9 = 8.6
+                    IR2to16 = 4.8
+                    IR16to30 = 4.8
+                    IR16to70 = 4.4
                 Case "Mean"
-                    Iwater = 2
-                    Ifeed = 3.9
-                    Isoil = 3.5
-                    Iveg = 2
-                    Ifruit = 2
-                    meatKB = 1.7
+                    IR3rdTri = 2
+                    IR0to2 = 3.9
+                    IR2to9 = 3.5
+                    IR2to16 = 2
+                    IR16to30 = 2
+                    IR16to70 = 1.7
             End Select
 
             Select Case MMIntakePercentile
                 Case "HighEnd"
-                    milkKP = 4.8
+                    MMIntakeRate = 4.8
                 Case "Mean"
-                    milkKP = 2
+                    MMIntakeRate = 2
             End Select
 
             If Tier2 = True Then
@@ -96,31 +96,31 @@ Module Beef
                             ' Option Strict Off converts each text value to Single using the
                             ' current culture. A list with fewer than six values throws and ends
                             ' the run with an error.
-                            Iwater = words.Item(0)
-                            Ifeed = words.Item(1)
-                            Isoil = words.Item(2)
-                            Iveg = words.Item(3)
-                            Ifruit = words.Item(4)
-                            meatKB = words.Item(5)
+                            IR3rdTri = words.Item(0)
+                            IR0to2 = words.Item(1)
+                            IR2to9 = words.Item(2)
+                            IR2to16 = words.Item(3)
+                            IR16to30 = words.Item(4)
+                            IR16to70 = words.Item(5)
                         Case "Mean"
                             Dim tempCurrent As String = xmlTier2(0).Item("Beef").Item("Mean").InnerText
                             Dim words As List(Of String) = New List(Of String)(tempCurrent.Split(New Char() {","c}))
-                            Iwater = words.Item(0)
-                            Ifeed = words.Item(1)
-                            Isoil = words.Item(2)
-                            Iveg = words.Item(3)
-                            Ifruit = words.Item(4)
-                            meatKB = words.Item(5)
+                            IR3rdTri = words.Item(0)
+                            IR0to2 = words.Item(1)
+                            IR2to9 = words.Item(2)
+                            IR2to16 = words.Item(3)
+                            IR16to30 = words.Item(4)
+                            IR16to70 = words.Item(5)
                     End Select
                     Select Case MMIntakePercentile
                         Case "HighEnd"
                             Dim tempCurrent As String = xmlTier2(0).Item("Beef").Item("HighEnd").InnerText
                             Dim words As List(Of String) = New List(Of String)(tempCurrent.Split(New Char() {","c}))
-                            milkKP = words.Item(4)
+                            MMIntakeRate = words.Item(4)
                         Case "Mean"
                             Dim tempCurrent As String = xmlTier2(0).Item("Beef").Item("Mean").InnerText
                             Dim words As List(Of String) = New List(Of String)(tempCurrent.Split(New Char() {","c}))
-                            milkKP = words.Item(4)
+                            MMIntakeRate = words.Item(4)
                     End Select
                 End If
                 'Beef Tier 2 EFs 
@@ -131,66 +131,66 @@ Module Beef
             End If
 
             '*** always default for water and beef ***
-            TrSs = 25550       '(water and beef)
+            TotalF = 25550       '(water and beef)
             If Tier2 = True Then
                 If xmlTier2(0).Item("Soil").Item("TfOn").InnerText = "Y" Then
                     ' Text that is not an integer throws here and ends the run with an error.
-                    TrSs = xmlTier2(0).Item("Soil").Item("Tf").InnerText
+                    TotalF = xmlTier2(0).Item("Soil").Item("Tf").InnerText
                 End If
             End If
 
             'Soil
-            CDdw = pastConc * DepRate * 86400
-            mewKFsoil = 0.693 / HalfLife
+            DailyDep = pastConc * DepRate * 86400
+            LambdaS = 0.693 / HalfLife
             ' A zero half-life gives Infinity, not NaN, so it is not reset here.
-            If Double.IsNaN(mewKFsoil) Then mewKFsoil = 0
+            If Double.IsNaN(LambdaS) Then LambdaS = 0
             ' A zero decay rate (infinite or NaN half-life) makes this 0/0, so the NaN checks turn
-            ' the soil terms to 0 rather than a no-decay value. Example: rate 0.001/day, TrSs
+            ' the soil terms to 0 rather than a no-decay value. Example: rate 0.001/day, TotalF
             ' 25550 gives about (0 - 1)/0.001 + 25550 = 24550.
-            tempCSS = (Math.Exp(-mewKFsoil * TrSs) - Math.Exp(-mewKFsoil * 0)) / mewKFsoil + TrSs
-            If Double.IsNaN(tempCSS) Then tempCSS = 0
-            CSsdw = (CDdw * tempCSS) / (mewKFsoil * SD * 1333 * TrSs)
-            If Double.IsNaN(CSsdw) Then CSsdw = 0
-            CSsiW = CSsdw * UF2
-            CDdw = pastConc * DepRate * 86400
-            CPsdw = CDdw * 0.7 / 0.2 * (1 - Math.Exp(-4.5))
-            CPsiW = CPsdw + CSsiW
+            IntCum = (Math.Exp(-LambdaS * TotalF) - Math.Exp(-LambdaS * 0)) / LambdaS + TotalF
+            If Double.IsNaN(IntCum) Then IntCum = 0
+            SoilConc = (DailyDep * IntCum) / (LambdaS * SD * 1333 * TotalF)
+            If Double.IsNaN(SoilConc) Then SoilConc = 0
+            SoilUptake = SoilConc * UF2
+            DailyDep = pastConc * DepRate * 86400
+            CropDeposition = DailyDep * 0.7 / 0.2 * (1 - Math.Exp(-4.5))
+            ConcPasture = CropDeposition + SoilUptake
             'Water
-            CSW = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
-            If Double.IsNaN(CSW) Then CSW = 0
+            ConcWater = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            If Double.IsNaN(ConcWater) Then ConcWater = 0
 
             'Grass
             Cgrass = Rth * pastConc
             'Water
-            Cwater = Rtw * FSW * CSW
+            Cwater = Rtw * FSW * ConcWater
             'Feed
             Cfeed = (1 - LFeed) * DWiw * 0 * 0
             'Pasture
-            Cpasture = LPasture * CPsiW * DWiw
+            Cpasture = LPasture * ConcPasture * DWiw
             'Soil
             soilIngToday = (1 - LPasture) * Bti * DWiw + LPasture * SsPasture * DWiw
-            Csoil = soilIngToday * CSsdw
+            Csoil = soilIngToday * SoilConc
 
             'Beef Conc
             CCF = (Cgrass + Cwater + Cfeed + Cpasture + Csoil) * Tco
 
             'Beef Dose
-            CD3rdTrim = CCF * Iwater * GRAF * L * (EF / 365) * 0.000001
-            CD0to2 = CCF * Ifeed * GRAF * L * (EF / 365) * 0.000001
-            CD2to9 = CCF * Isoil * GRAF * L * (EF / 365) * 0.000001
-            CD2to16 = CCF * Iveg * GRAF * L * (EF / 365) * 0.000001
-            CD16to30 = CCF * Ifruit * GRAF * L * (EF / 365) * 0.000001
-            CD16to70 = CCF * meatKB * GRAF * L * (EF / 365) * 0.000001
+            CD3rdTrim = CCF * IR3rdTri * GRAF * L * (EF / 365) * 0.000001
+            CD0to2 = CCF * IR0to2 * GRAF * L * (EF / 365) * 0.000001
+            CD2to9 = CCF * IR2to9 * GRAF * L * (EF / 365) * 0.000001
+            CD2to16 = CCF * IR2to16 * GRAF * L * (EF / 365) * 0.000001
+            CD16to30 = CCF * IR16to30 * GRAF * L * (EF / 365) * 0.000001
+            CD16to70 = CCF * IR16to70 * GRAF * L * (EF / 365) * 0.000001
 
             'Chronic doses - divided by 70 kg weight
-            CDc0to2 = CCF * Ifeed * GRAF * L * 0.000001 * 2 / 70
-            CDc2to16 = CCF * Iveg * GRAF * L * 0.000001 * 14 / 70
-            CDc16to70 = CCF * meatKB * GRAF * L * 0.000001 * 54 / 70
+            CDc0to2 = CCF * IR0to2 * GRAF * L * 0.000001 * 2 / 70
+            CDc2to16 = CCF * IR2to16 * GRAF * L * 0.000001 * 14 / 70
+            CDc16to70 = CCF * IR16to70 * GRAF * L * 0.000001 * 54 / 70
 
             'MM beef
-            mmCDMeat = CCF * milkKP * GRAF * L * (EF / 365) * 0.000001
+            mmCDMeat = CCF * MMIntakeRate * GRAF * L * (EF / 365) * 0.000001
             ' Unlike mmCDMeat, this dose is not scaled by EF/365.
-            mmCDMeatChronic = CCF * milkKP * GRAF * L * 0.000001
+            mmCDMeatChronic = CCF * MMIntakeRate * GRAF * L * 0.000001
 
             'Cancer Risks
             Cp3rdTrim = CD3rdTrim * CPF * 10 * ged3rdTrimester / 70

@@ -20,33 +20,33 @@ Module Dairy
         'Purpose - This code is designed to allow the user to revise any of the calculations used in the program.
         'History - Original code August 2008 Version 6
         '****************************************************************************************************************
-        Dim PastIntake, WaterIntake As Double
+        Dim SoilConc, WaterIntake As Double
         Dim IFS As Single = 115 '(mg/day) Incidental Soil Ingestion Rate
         Dim IFSM As Single = 575 'mg/day Incidental Soil Ingestion Rate for Mothers Milk Ingestion
         Dim BW As Single = 22 ' kg Beef Cow Body Weight
         Dim WaterIngestion As Single = 110
         Dim ED As Integer = 350
-        Dim DerivedConc As Double
-        Dim CFEnggByDepRate As Double
+        Dim IntCum As Double
+        Dim DailyDep As Double
         Dim CFPasture As Double
         Dim TotalPasture As Double
-        Dim TD As Double
+        Dim LambdaS As Double
         Dim Fdoses As Single = 0
         Dim FracDayGrz As Single = 0.01
         Dim FracDayFeed As Single = 0.05
-        Dim Uptake As Double
-        Dim MMIntake As Double
+        Dim SoilUptake As Double
+        Dim ConcPasture As Double
         Dim Tf As Integer
         Dim OutcomeDairy As New DairyRisk
-        Dim BioConcEgg As Double
-        Dim DairyFHHigh As Single
-        Dim DairyLeafyHigh As Single
-        Dim DairyExposedHigh As Single
-        Dim DairyProtectedHigh As Single
-        Dim DairyFHMean As Single
-        Dim DairyLeafyMean As Single
-        Dim MMF As Single
-        Dim ChronicCalc As Double
+        Dim CDairy As Double
+        Dim IR3rdTri As Single
+        Dim IR0to2 As Single
+        Dim IR16to30 As Single
+        Dim IR16to70 As Single
+        Dim IR2to9 As Single
+        Dim IR2to16 As Single
+        Dim MMIntakeRate As Single
+        Dim CropDeposition As Double
         Dim SoilIntake As Double
         Dim ForageIntake As Double
         Dim FeedIntake As Double
@@ -56,7 +56,7 @@ Module Dairy
         Dim MMChronicCalc As Double
         Dim Risk3rdTri, Risk0to2, Risk2to9, Risk2to16, Risk16to30, Risk16to70 As Double
         'multimedia calculation
-        Dim MediaConcMMSoil As Double
+        Dim ConcWater As Double
         ' WorkerEF is a Single, and assigning it to the Integer ED rounds it to a whole number of
         ' days.
         Try
@@ -69,28 +69,28 @@ Module Dairy
                 ' A percentile other than "HighEnd" or "Mean" leaves all six factors at 0, so
                 ' every intake, dose and risk comes out 0.
                 Case Is = "HighEnd"
-                    DairyFHHigh = 15.9
-                    DairyLeafyHigh = 116
-                    DairyFHMean = 61.4
-                    DairyLeafyMean = 15.9
-                    DairyExposedHigh = 15.9
-                    DairyProtectedHigh = 13.2
+                    IR3rdTri = 15.9
+                    IR0to2 = 116
+                    IR2to9 = 61.4
+                    IR2to16 = 15.9
+                    IR16to30 = 15.9
+                    IR16to70 = 13.2
                 Case Is = "Mean"
-                    DairyFHHigh = 5.4
-                    DairyLeafyHigh = 50.9
-                    DairyFHMean = 23.3
-                    DairyLeafyMean = 5.4
-                    DairyExposedHigh = 5.4
-                    DairyProtectedHigh = 4.3
+                    IR3rdTri = 5.4
+                    IR0to2 = 50.9
+                    IR2to9 = 23.3
+                    IR2to16 = 5.4
+                    IR16to30 = 5.4
+                    IR16to70 = 4.3
             End Select
 
             'Assign MM Impacts
             Select Case MMIntakePercentile
-                ' MMF defaults equal DairyExposedHigh for the same percentile (15.9 and 5.4).
+                ' MMIntakeRate defaults equal IR16to30 for the same percentile (15.9 and 5.4).
                 Case Is = "HighEnd"
-                    MMF = 15.9
+                    MMIntakeRate = 15.9
                 Case Is = "Mean"
-                    MMF = 5.4
+                    MMIntakeRate = 5.4
             End Select
 
 
@@ -104,33 +104,33 @@ Module Dairy
                         Case "HighEnd"
                             Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("HighEnd").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            DairyFHHigh = TokenList(0)
-                            DairyLeafyHigh = TokenList(1)
-                            DairyFHMean = TokenList(2)
-                            DairyLeafyMean = TokenList(3)
-                            DairyExposedHigh = TokenList(4)
-                            DairyProtectedHigh = TokenList(5)
+                            IR3rdTri = TokenList(0)
+                            IR0to2 = TokenList(1)
+                            IR2to9 = TokenList(2)
+                            IR2to16 = TokenList(3)
+                            IR16to30 = TokenList(4)
+                            IR16to70 = TokenList(5)
                         Case "Mean"
                             Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("Mean").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            DairyFHHigh = TokenList(0)
-                            DairyLeafyHigh = TokenList(1)
-                            DairyFHMean = TokenList(2)
-                            DairyLeafyMean = TokenList(3)
-                            DairyExposedHigh = TokenList(4)
-                            DairyProtectedHigh = TokenList(5)
+                            IR3rdTri = TokenList(0)
+                            IR0to2 = TokenList(1)
+                            IR2to9 = TokenList(2)
+                            IR2to16 = TokenList(3)
+                            IR16to30 = TokenList(4)
+                            IR16to70 = TokenList(5)
                     End Select
                     Select Case MMIntakePercentile
                         Case "HighEnd"
                             Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("HighEnd").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            ' The fifth token is DairyExposedHigh's slot, which keeps the same
+                            ' The fifth token is IR16to30's slot, which keeps the same
                             ' pairing as the defaults.
-                            MMF = TokenList(4)
+                            MMIntakeRate = TokenList(4)
                         Case "Mean"
                             Dim Tier2Item As String = xmlTier2(0).Item("Dairy").Item("Mean").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            MMF = TokenList(4)
+                            MMIntakeRate = TokenList(4)
                     End Select
                 End If
                 ' This runs after the RecType check, so EF replaces the worker value as well.
@@ -147,69 +147,69 @@ Module Dairy
             'the surface density of the soil stack, the radioactive half-life, the mixing depth, and the length of the soil stack
             ' see section of background document on agricultural/home food pathways
 
-            CFEnggByDepRate = pastConc * DepRate * 86400 ' ug/m2/day
-            ' A zero HalfLife makes TD infinite rather than NaN. Exp(-TD * 0) is then NaN, so
-            ' DerivedConc falls to 0 below.
-            TD = 0.693 / HalfLife
-            If Double.IsNaN(TD) Then TD = 0 'divide by zero
-            ' This equals Tf - (1 - e^(-TD*Tf))/TD. For example, HalfLife = 0.693*Tf gives TD*Tf =
-            ' 1 and DerivedConc ≈ 0.368*Tf, about 9400 for Tf 25550.
-            DerivedConc = (Exp(-TD * Tf) - Exp(-TD * 0)) / TD + Tf
-            If Double.IsNaN(DerivedConc) Then DerivedConc = 0 'divide by zero
+            DailyDep = pastConc * DepRate * 86400 ' ug/m2/day
+            ' A zero HalfLife makes LambdaS infinite rather than NaN. Exp(-LambdaS * 0) is then NaN, so
+            ' IntCum falls to 0 below.
+            LambdaS = 0.693 / HalfLife
+            If Double.IsNaN(LambdaS) Then LambdaS = 0 'divide by zero
+            ' This equals Tf - (1 - e^(-LambdaS*Tf))/LambdaS. For example, HalfLife = 0.693*Tf gives LambdaS*Tf =
+            ' 1 and IntCum ≈ 0.368*Tf, about 9400 for Tf 25550.
+            IntCum = (Exp(-LambdaS * Tf) - Exp(-LambdaS * 0)) / LambdaS + Tf
+            If Double.IsNaN(IntCum) Then IntCum = 0 'divide by zero
 
             'Ingestion rate of soil in pasture feed
-            PastIntake = ((CFEnggByDepRate * DerivedConc) / (TD * SD * 1333 * Tf))
-            If Double.IsNaN(PastIntake) Then PastIntake = 0 'divide by zero
+            SoilConc = ((DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf))
+            If Double.IsNaN(SoilConc) Then SoilConc = 0 'divide by zero
 
-            Uptake = PastIntake * UF2
+            SoilUptake = SoilConc * UF2
 
             'Dose Calculations
-            CFEnggByDepRate = pastConc * DepRate * 86400 'ug/m2/day
-            ' The factor 0.7/0.2*(1 - e^-4.5) ≈ 3.5*0.989 ≈ 3.46, so ChronicCalc is about 3.46
+            DailyDep = pastConc * DepRate * 86400 'ug/m2/day
+            ' The factor 0.7/0.2*(1 - e^-4.5) ≈ 3.5*0.989 ≈ 3.46, so CropDeposition is about 3.46
             ' times the daily deposition.
-            ChronicCalc = CFEnggByDepRate * 0.7 / 0.2 * (1 - (Exp(-4.5)))
+            CropDeposition = DailyDep * 0.7 / 0.2 * (1 - (Exp(-4.5)))
 
-            MMIntake = ChronicCalc + Uptake
+            ConcPasture = CropDeposition + SoilUptake
 
             'Calculate Multimedia intake
-            MediaConcMMSoil = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
-            If Double.IsNaN(MediaConcMMSoil) Then MediaConcMMSoil = 0 'divide by zero
+            ConcWater = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            If Double.IsNaN(ConcWater) Then ConcWater = 0 'divide by zero
 
             'Soil Intake
             SoilIntake = IFS * pastConc
             'Water Intake
-            WaterIntake = WaterIngestion * FSW * MediaConcMMSoil
+            WaterIntake = WaterIngestion * FSW * ConcWater
 
             'Forage intake
             ForageIntake = (1 - LFeed) * BW * 0 * 0
             'Feed Intake
-            FeedIntake = LPasture * MMIntake * BW
+            FeedIntake = LPasture * ConcPasture * BW
             'Pasture Intake
             CFPasture = (1 - LPasture) * FracDayGrz * BW + LPasture * FracDayFeed * BW
             ' Example: LPasture 0.5 and BW 22 give 0.5*0.01*22 + 0.5*0.05*22 = 0.11 + 0.55 = 0.66.
-            TotalPasture = CFPasture * PastIntake
+            TotalPasture = CFPasture * SoilConc
 
             'Daily intake
-            BioConcEgg = (SoilIntake + WaterIntake + ForageIntake + FeedIntake + TotalPasture) * Tco
+            CDairy = (SoilIntake + WaterIntake + ForageIntake + FeedIntake + TotalPasture) * Tco
 
             ' In VB "/" always yields Double, so ED/365 is a fraction (350/365 ≈ 0.959) and is not
             ' truncated to 0.
-            Intake3rdTri = BioConcEgg * DairyFHHigh * GRAF * L * (ED / 365) * 0.000001
-            Intake0to2 = BioConcEgg * DairyLeafyHigh * GRAF * L * (ED / 365) * 0.000001
-            Intake2to9 = BioConcEgg * DairyFHMean * GRAF * L * (ED / 365) * 0.000001
-            Intake2to16 = BioConcEgg * DairyLeafyMean * GRAF * L * (ED / 365) * 0.000001
-            Intake16to30 = BioConcEgg * DairyExposedHigh * GRAF * L * (ED / 365) * 0.000001
-            Intake16to70 = BioConcEgg * DairyProtectedHigh * GRAF * L * (ED / 365) * 0.000001
+            Intake3rdTri = CDairy * IR3rdTri * GRAF * L * (ED / 365) * 0.000001
+            Intake0to2 = CDairy * IR0to2 * GRAF * L * (ED / 365) * 0.000001
+            Intake2to9 = CDairy * IR2to9 * GRAF * L * (ED / 365) * 0.000001
+            Intake2to16 = CDairy * IR2to16 * GRAF * L * (ED / 365) * 0.000001
+            Intake16to30 = CDairy * IR16to30 * GRAF * L * (ED / 365) * 0.000001
+            Intake16to70 = CDairy * IR16to70 * GRAF * L * (ED / 365) * 0.000001
             ' The weights 2/70 + 14/70 + 54/70 sum to 1, a 70-year average over the 0–2, 2–16 and
             ' 16–70 factors. ED is not applied to the chronic dose.
-            ChronicDose0to2 = BioConcEgg * DairyLeafyHigh * GRAF * L * 0.000001 * 2 / 70
-            ChronicDose2to16 = BioConcEgg * DairyLeafyMean * GRAF * L * 0.000001 * 14 / 70
-            ChronicDose16to70 = BioConcEgg * DairyProtectedHigh * GRAF * L * 0.000001 * 54 / 70
+            ChronicDose0to2 = CDairy * IR0to2 * GRAF * L * 0.000001 * 2 / 70
+            ChronicDose2to16 = CDairy * IR2to16 * GRAF * L * 0.000001 * 14 / 70
+            ChronicDose16to70 = CDairy * IR16to70 * GRAF * L * 0.000001 * 54 / 70
 
             'Mothers milk
-            MMCancerCalc = BioConcEgg * MMF * GRAF * L * (ED / 365) * 0.000001
+            MMCancerCalc = CDairy * MMIntakeRate * GRAF * L * (ED / 365) * 0.000001
             ' This matches MMCancerCalc without the ED/365 fraction.
-            MMChronicCalc = BioConcEgg * MMF * GRAF * L * 0.000001
+            MMChronicCalc = CDairy * MMIntakeRate * GRAF * L * 0.000001
 
             'Risk Assessment
             Risk3rdTri = Intake3rdTri * CPF * 10 * ged3rdTrimester / 70      '3rd Trimester - note the 10 multipler for "children"

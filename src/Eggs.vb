@@ -19,7 +19,7 @@ Module Eggs
         'Purpose - This code is designed to allow the user to revise any of the calculations used in the program.
         'History - Original code August 2008 Version 6
         '****************************************************************************************************************
-        Dim PastIntake As Double 'Incidental Past Ingestion Rate (mg/day)
+        Dim SoilConc As Double
 
         Dim IFS As Single = 0.4 ' "kg" Incidental Soil Ingestion Rate
         Dim IFSM As Single = 1.6 '"kg" Incidental Soil Ingestion Rate for Mothers Milk Ingestion
@@ -27,23 +27,23 @@ Module Eggs
         Dim ED As Integer = 350 ' Residential Exposure Duration
         Dim OutcomeEggs As New EggsRisk
         Dim Tf As Integer
-        Dim CFEnggByDepRate As Double
-        Dim MFfm As Single
-        Dim eggsHighEndLeafy2 As Single
-        Dim eggsHighEndExposed2 As Single
-        Dim eggsHighEndProtected2 As Single
-        Dim eggsHighEndRoot2 As Single
-        Dim eggsMeanLeafy2 As Single
-        Dim eggsMeanExposed2 As Single
-        Dim pi As Double
-        Dim NewDerivedConc As Double
-        Dim eggsUptake As Double
-        Dim ChronicCalc As Double
+        Dim DailyDep As Double
+        Dim MMIntakeRate As Single
+        Dim IR3rdTri As Single
+        Dim IR0to2 As Single
+        Dim IR2to9 As Single
+        Dim IR2to16 As Single
+        Dim IR16to30 As Single
+        Dim IR16to70 As Single
+        Dim LambdaS As Double
+        Dim IntCum As Double
+        Dim SoilUptake As Double
+        Dim CropDeposition As Double
         Dim LeafyIntake, ExposedIntake, ProtectedIntake, RootIntake As Double
         Dim SoilIntake As Double
         Dim WaterIntake As Double
         Dim eggsOtherFd As Double
-        Dim eggsChicFd1 As Double
+        Dim CropFeedIntake As Double
         Dim eggsChicFdFR1 As Double
         Dim eggL As Double
         Dim eggsLdz As Double
@@ -60,7 +60,7 @@ Module Eggs
         Dim QM As Single = 0.02
 
         'variables added for the multimedia tool
-        Dim MediaConcMMSoil As Double
+        Dim ConcWater As Double
 
         Try
 
@@ -72,30 +72,30 @@ Module Eggs
                 ' A percentile other than "HighEnd" or "Mean" leaves all six factors at 0, so
                 ' every intake, dose and risk comes out 0.
                 Case Is = "HighEnd"
-                    eggsHighEndLeafy2 = 4.2
-                    eggsHighEndExposed2 = 15
-                    eggsHighEndProtected2 = 9.4
-                    eggsHighEndRoot2 = 4.2
-                    eggsMeanLeafy2 = 4.2
-                    eggsMeanExposed2 = 3.4
+                    IR3rdTri = 4.2
+                    IR0to2 = 15
+                    IR2to9 = 9.4
+                    IR2to16 = 4.2
+                    IR16to30 = 4.2
+                    IR16to70 = 3.4
                 Case Is = "Mean"
-                    eggsHighEndLeafy2 = 1.6
-                    eggsHighEndExposed2 = 6.1
-                    eggsHighEndProtected2 = 3.9
-                    eggsHighEndRoot2 = 1.6
-                    eggsMeanLeafy2 = 1.6
-                    eggsMeanExposed2 = 1.3
+                    IR3rdTri = 1.6
+                    IR0to2 = 6.1
+                    IR2to9 = 3.9
+                    IR2to16 = 1.6
+                    IR16to30 = 1.6
+                    IR16to70 = 1.3
             End Select
 
 
             'Assign MM Values
             Select Case MMIntakePercentile
                 Case Is = "HighEnd"
-                    ' MFfm defaults equal eggsMeanLeafy2 for the same percentile (4.2 and 1.6),
+                    ' MMIntakeRate defaults equal IR16to30 for the same percentile (4.2 and 1.6),
                     ' and the Tier2 branch keeps this by reading the fifth token.
-                    MFfm = 4.2
+                    MMIntakeRate = 4.2
                 Case Is = "Mean"
-                    MFfm = 1.6
+                    MMIntakeRate = 1.6
             End Select
 
             If Tier2 = True Then
@@ -108,31 +108,31 @@ Module Eggs
                         Case "HighEnd"
                             Dim Tier2Item As String = xmlTier2(0).Item("Egg").Item("HighEnd").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            eggsHighEndLeafy2 = TokenList(0)
-                            eggsHighEndExposed2 = TokenList(1)
-                            eggsHighEndProtected2 = TokenList(2)
-                            eggsHighEndRoot2 = TokenList(3)
-                            eggsMeanLeafy2 = TokenList(4)
-                            eggsMeanExposed2 = TokenList(5)
+                            IR3rdTri = TokenList(0)
+                            IR0to2 = TokenList(1)
+                            IR2to9 = TokenList(2)
+                            IR2to16 = TokenList(3)
+                            IR16to30 = TokenList(4)
+                            IR16to70 = TokenList(5)
                         Case "Mean"
                             Dim Tier2Item As String = xmlTier2(0).Item("Egg").Item("Mean").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            eggsHighEndLeafy2 = TokenList(0)
-                            eggsHighEndExposed2 = TokenList(1)
-                            eggsHighEndProtected2 = TokenList(2)
-                            eggsHighEndRoot2 = TokenList(3)
-                            eggsMeanLeafy2 = TokenList(4)
-                            eggsMeanExposed2 = TokenList(5)
+                            IR3rdTri = TokenList(0)
+                            IR0to2 = TokenList(1)
+                            IR2to9 = TokenList(2)
+                            IR2to16 = TokenList(3)
+                            IR16to30 = TokenList(4)
+                            IR16to70 = TokenList(5)
                     End Select
                     Select Case MMIntakePercentile
                         Case "HighEnd"
                             Dim Tier2Item As String = xmlTier2(0).Item("Egg").Item("HighEnd").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            MFfm = TokenList(4)
+                            MMIntakeRate = TokenList(4)
                         Case "Mean"
                             Dim Tier2Item As String = xmlTier2(0).Item("Egg").Item("Mean").InnerText
                             Dim TokenList As New List(Of String)(Tier2Item.Split(","))
-                            MFfm = TokenList(4)
+                            MMIntakeRate = TokenList(4)
                     End Select
                 End If
 
@@ -149,92 +149,92 @@ Module Eggs
             'Derived Concentration is a function of the untilled soil (Soil Stack Concentration in ug/kg dry soil wt), 
             'the surface density of the soil stack, the radioactive half-life, the mixing depth, and the length of the soil stack
             'See section of background document on agricultural/home food pathways
-            CFEnggByDepRate = Conc * DepRate * 86400
-            ' Nothing in this method guards against NaN. A zero HalfLife makes NewDerivedConc NaN,
+            DailyDep = Conc * DepRate * 86400
+            ' Nothing in this method guards against NaN. A zero HalfLife makes IntCum NaN,
             ' which flows into every output and is reset to 0 at the end.
-            pi = 0.693 / HalfLife
-            ' This equals Tf - (1 - e^(-pi*Tf))/pi, the same form as Dairy and Dermal.
-            NewDerivedConc = (Exp(-pi * Tf) - Exp(-pi * 0)) / pi + Tf
+            LambdaS = 0.693 / HalfLife
+            ' This equals Tf - (1 - e^(-LambdaS*Tf))/LambdaS, the same form as Dairy and Dermal.
+            IntCum = (Exp(-LambdaS * Tf) - Exp(-LambdaS * 0)) / LambdaS + Tf
 
             'Incidental Soil Ingestion Rate
-            PastIntake = ((CFEnggByDepRate * NewDerivedConc) / (pi * SD * 1333 * Tf))   'mg/day
+            SoilConc = ((DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf))   'mg/day
 
 
 
             'Incidental Soil Ingestion Rate Based on Leafy-Stage ('Leafy')
-            eggsUptake = PastIntake * UF2Leafy 'mg/day
-            ' All four vegetable stages share PastIntake and differ only in the uptake factor and
+            SoilUptake = SoilConc * UF2Leafy 'mg/day
+            ' All four vegetable stages share SoilConc and differ only in the uptake factor and
             ' the deposition factor. For leafy the factor is 0.2/0.2*(1 - e^-4.5) ≈ 0.989.
-            CFEnggByDepRate = Conc * DepRate * 86400 'ug/m2/day
-            ChronicCalc = CFEnggByDepRate * 0.2 / 0.2 * (1 - (Exp(-4.5)))
-            LeafyIntake = ChronicCalc + eggsUptake
+            DailyDep = Conc * DepRate * 86400 'ug/m2/day
+            CropDeposition = DailyDep * 0.2 / 0.2 * (1 - (Exp(-4.5)))
+            LeafyIntake = CropDeposition + SoilUptake
 
             'Incidental Soil Ingestion Rate Based on 'Fully Exposed' Vegetables
-            eggsUptake = PastIntake * UF2Exposed 'mg/day
-            CFEnggByDepRate = Conc * DepRate * 86400
+            SoilUptake = SoilConc * UF2Exposed 'mg/day
+            DailyDep = Conc * DepRate * 86400
             ' The exposed factor is 0.1/0.2*(1 - e^-9) ≈ 0.500.
-            ChronicCalc = CFEnggByDepRate * 0.1 / 0.2 * (1 - (Exp(-9)))
-            ExposedIntake = ChronicCalc + eggsUptake
+            CropDeposition = DailyDep * 0.1 / 0.2 * (1 - (Exp(-9)))
+            ExposedIntake = CropDeposition + SoilUptake
 
 
             'Incidental Soil Ingestion Rate Based on 'Fully Protected' Vegetables
-            eggsUptake = PastIntake * UF2Protected 'mg/day
-            CFEnggByDepRate = Conc * DepRate * 86400
+            SoilUptake = SoilConc * UF2Protected 'mg/day
+            DailyDep = Conc * DepRate * 86400
             ' The deposition factor is 0 for protected and root stages, so their intake is the
             ' uptake term alone.
-            ChronicCalc = CFEnggByDepRate * 0 / 0.2 * (1 - (Exp(-9)))
-            ProtectedIntake = ChronicCalc + eggsUptake
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - (Exp(-9)))
+            ProtectedIntake = CropDeposition + SoilUptake
 
             'Incidental Soil Ingestion Rate Based on Root Vegetables 'Root'
-            eggsUptake = PastIntake * UF2Root 'mg/day
-            CFEnggByDepRate = Conc * DepRate * 86400
-            ChronicCalc = CFEnggByDepRate * 0 / 0.2 * (1 - (Exp(-4.5)))
-            RootIntake = ChronicCalc + eggsUptake
+            SoilUptake = SoilConc * UF2Root 'mg/day
+            DailyDep = Conc * DepRate * 86400
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - (Exp(-4.5)))
+            RootIntake = CropDeposition + SoilUptake
 
 
             'Calculate Multimedia intake
-            MediaConcMMSoil = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            ConcWater = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
 
             'Soil Intake
             SoilIntake = IFS * Conc
 
             'Water Intake
-            WaterIntake = UF1 * FSW * MediaConcMMSoil
+            WaterIntake = UF1 * FSW * ConcWater
 
             'Feed Intake
             eggsOtherFd = 0
             ' Each stage's intake is weighted by its fraction, and the sum is scaled by UF2 (0.12)
             ' and LFeed.
-            eggsChicFd1 = 1 * UF2 * LFeed * LeafyIntake * FLeafy + 1 * UF2 * LFeed * ExposedIntake * FExposed + 1 * UF2 * LFeed * ProtectedIntake * FProtected + 1 * UF2 * LFeed * RootIntake * FRoot
+            CropFeedIntake = 1 * UF2 * LFeed * LeafyIntake * FLeafy + 1 * UF2 * LFeed * ExposedIntake * FExposed + 1 * UF2 * LFeed * ProtectedIntake * FProtected + 1 * UF2 * LFeed * RootIntake * FRoot
             eggsChicFdFR1 = 0
 
             'Chicken Soil Ingestion
             eggL = (1 - LSoil) * QL * UF2 + LSoil * QM * UF2
 
-            ' With QL at 0, eggL is LSoil*0.02*0.12, so LSoil 1 gives 0.0024 times PastIntake.
-            eggsLdz = eggL * PastIntake
+            ' With QL at 0, eggL is LSoil*0.02*0.12, so LSoil 1 gives 0.0024 times SoilConc.
+            eggsLdz = eggL * SoilConc
 
             'Daily intake
-            EggConc = (SoilIntake + WaterIntake + eggsChicFd1 + eggsOtherFd + eggsChicFdFR1 + eggsLdz) * Tco
+            EggConc = (SoilIntake + WaterIntake + CropFeedIntake + eggsOtherFd + eggsChicFdFR1 + eggsLdz) * Tco
 
             ' The six bins use the six factors in their declared order. ED/365 is a Double
             ' fraction, for example 350/365 ≈ 0.959.
-            Intake3rdTri = EggConc * eggsHighEndLeafy2 * GRAF * L * (ED / 365) * 0.000001
-            Intake0to2 = EggConc * eggsHighEndExposed2 * GRAF * L * (ED / 365) * 0.000001
-            Intake2to9 = EggConc * eggsHighEndProtected2 * GRAF * L * (ED / 365) * 0.000001
-            Intake2to16 = EggConc * eggsHighEndRoot2 * GRAF * L * (ED / 365) * 0.000001
-            Intake16to30 = EggConc * eggsMeanLeafy2 * GRAF * L * (ED / 365) * 0.000001
-            Intake16to70 = EggConc * eggsMeanExposed2 * GRAF * L * (ED / 365) * 0.000001
+            Intake3rdTri = EggConc * IR3rdTri * GRAF * L * (ED / 365) * 0.000001
+            Intake0to2 = EggConc * IR0to2 * GRAF * L * (ED / 365) * 0.000001
+            Intake2to9 = EggConc * IR2to9 * GRAF * L * (ED / 365) * 0.000001
+            Intake2to16 = EggConc * IR2to16 * GRAF * L * (ED / 365) * 0.000001
+            Intake16to30 = EggConc * IR16to30 * GRAF * L * (ED / 365) * 0.000001
+            Intake16to70 = EggConc * IR16to70 * GRAF * L * (ED / 365) * 0.000001
             ' The weights 2/70 + 14/70 + 54/70 sum to 1, using the same factors as Intake0to2,
             ' Intake2to16 and Intake16to70. ED is not applied.
-            ChronicDose0to2 = EggConc * eggsHighEndExposed2 * GRAF * L * 0.000001 * 2 / 70
-            ChronicDose2to16 = EggConc * eggsHighEndRoot2 * GRAF * L * 0.000001 * 14 / 70
-            ChronicDose16to70 = EggConc * eggsMeanExposed2 * GRAF * L * 0.000001 * 54 / 70
+            ChronicDose0to2 = EggConc * IR0to2 * GRAF * L * 0.000001 * 2 / 70
+            ChronicDose2to16 = EggConc * IR2to16 * GRAF * L * 0.000001 * 14 / 70
+            ChronicDose16to70 = EggConc * IR16to70 * GRAF * L * 0.000001 * 54 / 70
 
             'Multimedia calculation
-            MMCancerCalc = EggConc * MFfm * GRAF * L * (ED / 365) * 0.000001
+            MMCancerCalc = EggConc * MMIntakeRate * GRAF * L * (ED / 365) * 0.000001
             ' This matches MMCancerCalc without the ED/365 fraction.
-            MMChronicCalc = EggConc * MFfm * GRAF * L * 0.000001
+            MMChronicCalc = EggConc * MMIntakeRate * GRAF * L * 0.000001
 
             'Risk Assessment
             Risk3rdTri = Intake3rdTri * CPF * 10 * ged3rdTrimester / 70        '3rd Trimester - note the 10 multipler for "children"
@@ -252,7 +252,7 @@ Module Eggs
             OutcomeEggs.MMCancerDose = MMCancerCalc
             OutcomeEggs.MMChronicDose = MMChronicCalc
 
-            ' A NaN from any earlier step, including 0/0 in MediaConcMMSoil, is reported as 0.
+            ' A NaN from any earlier step, including 0/0 in ConcWater, is reported as 0.
             If Double.IsNaN(OutcomeEggs.Cancer) = True Then
                 OutcomeEggs.Cancer = 0
             End If

@@ -22,11 +22,11 @@ Module Pork
         Dim IAF As Single = 0
         Dim DRSA As Single = 0.04
 
-        Dim dblKeTotal As Double
-        Dim intTf As Integer
-        Dim MaxHNVf, MaxHNVeb, MaxHNVps, MaxHNVbf, MaxHNVpsd, MaxHNVbfd As Single
+        Dim LambdaS As Double
+        Dim TotalF As Integer
+        Dim IR3rdTri, IR0to2, IR2to9, IR2to16, IR16to30, IR16to70 As Single
         Dim MMIntakeRate As Single
-        Dim DepFlux As Double
+        Dim DailyDep As Double
         Dim PorkResults As PorkRisk
         Try
             ' A fractional WorkerEF is rounded to a whole number of days when stored in the
@@ -37,20 +37,20 @@ Module Pork
             ' An unrecognized percentile leaves every intake rate at 0, so every dose is 0.
             Select Case IntakePercentile
                 Case "HighEnd" '95th Percentile
-                    MaxHNVf = 4.7
-                    MaxHNVeb = 11.4
-                    MaxHNVps = 9
-                    MaxHNVbf = 4.7
-                    MaxHNVpsd = 4.7
-                    MaxHNVbfd = 3.8
+                    IR3rdTri = 4.7
+                    IR0to2 = 11.4
+                    IR2to9 = 9
+                    IR2to16 = 4.7
+                    IR16to30 = 4.7
+                    IR16to70 = 3.8
 
                 Case "Mean" 'Mean Value
-                    MaxHNVf = 1.8
-                    MaxHNVeb = 4.5
-                    MaxHNVps = 3.7
-                    MaxHNVbf = 1.8
-                    MaxHNVpsd = 1.8
-                    MaxHNVbfd = 1.5
+                    IR3rdTri = 1.8
+                    IR0to2 = 4.5
+                    IR2to9 = 3.7
+                    IR2to16 = 1.8
+                    IR16to30 = 1.8
+                    IR16to70 = 1.5
             End Select
 
             Select Case MMIntakePercentile
@@ -68,25 +68,25 @@ Module Pork
                         Case "HighEnd"
                             Dim TextArray1() As String = xmlTier2(0)("Pig")("HighEnd").InnerText.Split(",")
                             Dim TextArray As New List(Of String)(TextArray1)
-                            MaxHNVf = TextArray(0)
-                            MaxHNVeb = TextArray(1)
-                            MaxHNVps = TextArray(2)
-                            MaxHNVbf = TextArray(3)
-                            MaxHNVpsd = TextArray(4)
-                            MaxHNVbfd = TextArray(5)
+                            IR3rdTri = TextArray(0)
+                            IR0to2 = TextArray(1)
+                            IR2to9 = TextArray(2)
+                            IR2to16 = TextArray(3)
+                            IR16to30 = TextArray(4)
+                            IR16to70 = TextArray(5)
 
                         Case "Mean"
                             Dim TextArray1() As String = xmlTier2(0)("Pig")("Mean").InnerText.Split(",")
                             Dim TextArray As New List(Of String)(TextArray1)
-                            MaxHNVf = TextArray(0)
-                            MaxHNVeb = TextArray(1)
-                            MaxHNVps = TextArray(2)
-                            MaxHNVbf = TextArray(3)
-                            MaxHNVpsd = TextArray(4)
-                            MaxHNVbfd = TextArray(5)
+                            IR3rdTri = TextArray(0)
+                            IR0to2 = TextArray(1)
+                            IR2to9 = TextArray(2)
+                            IR2to16 = TextArray(3)
+                            IR16to30 = TextArray(4)
+                            IR16to70 = TextArray(5)
                     End Select
                     ' The mother's milk rate reuses the fifth Pig entry, the same slot as
-                    ' MaxHNVpsd. This matches the defaults of 4.7 and 1.8.
+                    ' IR16to30. This matches the defaults of 4.7 and 1.8.
                     Select Case MMIntakePercentile
                         Case "HighEnd" 'Mother's Milk 95th Percentile
                             Dim TextArray4() As String = xmlTier2(0)("Pig")("HighEnd").InnerText.Split(",")
@@ -108,85 +108,85 @@ Module Pork
             End If
 
             ' The default averaging time is 70 years of 365 days, which is 25550 days.
-            intTf = 365 * 70
+            TotalF = 365 * 70
             If Tier2 = True Then
                 If xmlTier2(0)("Soil")("TfOn").InnerText = "Y" Then
-                    intTf = xmlTier2(0)("Soil")("Tf").InnerText
+                    TotalF = xmlTier2(0)("Soil")("Tf").InnerText
                 End If
             End If
 
-            DepFlux = Conc * DepRate * 86400
+            DailyDep = Conc * DepRate * 86400
             ' 0.693 approximates ln 2, turning HalfLife into a first-order loss rate k. A HalfLife
-            ' of 0 makes k infinite. initate then becomes NaN and is reset to 0, so dblCs ends up
+            ' of 0 makes k infinite. IntCum then becomes NaN and is reset to 0, so SoilConc ends up
             ' 0.
-            dblKeTotal = 0.693 / HalfLife
-            If Double.IsNaN(dblKeTotal) = True Then dblKeTotal = 0
+            LambdaS = 0.693 / HalfLife
+            If Double.IsNaN(LambdaS) = True Then LambdaS = 0
 
-            ' initate equals Tf - (1 - e^(-k*Tf)) / k. With k = 0.001 and Tf = 25550 it is about
+            ' IntCum equals Tf - (1 - e^(-k*Tf)) / k. With k = 0.001 and Tf = 25550 it is about
             ' 24550.
-            Dim initate As Double = (Exp(-dblKeTotal * intTf) - Exp(-dblKeTotal * 0)) / dblKeTotal + intTf
+            Dim IntCum As Double = (Exp(-LambdaS * TotalF) - Exp(-LambdaS * 0)) / LambdaS + TotalF
 
-            If Double.IsNaN(initate) = True Then initate = 0
+            If Double.IsNaN(IntCum) = True Then IntCum = 0
 
-            Dim dblCs As Double = DepFlux * initate / (dblKeTotal * SD * 1333 * intTf)
-            If Double.IsNaN(dblCs) = True Then dblCs = 0
+            Dim SoilConc As Double = DailyDep * IntCum / (LambdaS * SD * 1333 * TotalF)
+            If Double.IsNaN(SoilConc) = True Then SoilConc = 0
 
-            ' Each crop concentration is a direct deposition term plus dblCs times its uptake
-            ' factor. The deposition term is about 0.989 of DepFlux for Neat and 0.5 for
-            ' CbeefStored. It is 0 for CbeefProtected and Cmilk, so those two come from soil
+            ' Each crop concentration is a direct deposition term plus SoilConc times its uptake
+            ' factor. The deposition term is about 0.989 of DailyDep for ConcLeafy and 0.5 for
+            ' ConcExposed. It is 0 for ConcProtected and ConcRoot, so those two come from soil
             ' alone.
-            Dim potato As Double = dblCs * UF2Leafy
-            DepFlux = Conc * DepRate * 86400
-            Dim CStotalImpact As Double = DepFlux * 0.2 / 0.2 * (1 - Exp(-4.5))
-            Dim Neat As Double = CStotalImpact + potato
-            potato = dblCs * UF2Exposed
-            DepFlux = Conc * DepRate * 86400
-            CStotalImpact = DepFlux * 0.1 / 0.2 * (1 - Exp(-9))
-            Dim CbeefStored As Double = CStotalImpact + potato
-            potato = dblCs * UF2Protected
-            DepFlux = Conc * DepRate * 86400
-            CStotalImpact = DepFlux * 0 / 0.2 * (1 - Exp(-9))
-            Dim CbeefProtected As Double = CStotalImpact + potato
-            potato = dblCs * UF2Root
-            DepFlux = Conc * DepRate * 86400
-            CStotalImpact = DepFlux * 0 / 0.2 * (1 - Exp(-4.5))
-            Dim Cmilk As Double = CStotalImpact + potato
+            Dim SoilUptake As Double = SoilConc * UF2Leafy
+            DailyDep = Conc * DepRate * 86400
+            Dim CropDeposition As Double = DailyDep * 0.2 / 0.2 * (1 - Exp(-4.5))
+            Dim ConcLeafy As Double = CropDeposition + SoilUptake
+            SoilUptake = SoilConc * UF2Exposed
+            DailyDep = Conc * DepRate * 86400
+            CropDeposition = DailyDep * 0.1 / 0.2 * (1 - Exp(-9))
+            Dim ConcExposed As Double = CropDeposition + SoilUptake
+            SoilUptake = SoilConc * UF2Protected
+            DailyDep = Conc * DepRate * 86400
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Exp(-9))
+            Dim ConcProtected As Double = CropDeposition + SoilUptake
+            SoilUptake = SoilConc * UF2Root
+            DailyDep = Conc * DepRate * 86400
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Exp(-4.5))
+            Dim ConcRoot As Double = CropDeposition + SoilUptake
 
             ' A NaN result, such as a zero numerator with WV * VC of 0, is reset to 0.
-            Dim CStotalw As Double = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
-            If Double.IsNaN(CStotalw) = True Then CStotalw = 0
+            Dim ConcWater As Double = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            If Double.IsNaN(ConcWater) = True Then ConcWater = 0
 
             Dim CSairIngest As Double = FB * Conc
 
-            Dim CSdrinkIngest As Double = DBR * FSW * CStotalw
+            Dim CSdrinkIngest As Double = DBR * FSW * ConcWater
 
             Dim CPestIngest As Double = 0
 
-            Dim CubeefIngest As Double = 1 * AAF * LFeed * Neat * FLeafy + 1 * AAF * LFeed * CbeefStored * FExposed + _
-                                         1 * AAF * LFeed * CbeefProtected * FProtected + 1 * AAF * LFeed * Cmilk * FRoot
+            Dim CropFeedIntake As Double = 1 * AAF * LFeed * ConcLeafy * FLeafy + 1 * AAF * LFeed * ConcExposed * FExposed + _
+                                         1 * AAF * LFeed * ConcProtected * FProtected + 1 * AAF * LFeed * ConcRoot * FRoot
 
             Dim CProtectedIngestGard As Double = 0
 
             ' IAF is 0, so only the LSoil term counts: LSoil * 0.04 * 2.4 = LSoil * 0.096.
             Dim SoilIngestRate As Double = (1 - LSoil) * IAF * AAF + LSoil * DRSA * AAF
-            Dim CsoilIngest As Double = SoilIngestRate * dblCs
+            Dim CsoilIngest As Double = SoilIngestRate * SoilConc
 
-            Dim CPork As Double = (CSairIngest + CSdrinkIngest + CubeefIngest + CPestIngest + CProtectedIngestGard + CsoilIngest) * Tco
+            Dim CPork As Double = (CSairIngest + CSdrinkIngest + CropFeedIntake + CPestIngest + CProtectedIngestGard + CsoilIngest) * Tco
 
             ' Cancer doses are scaled by the share of days exposed. For example, EF 350 gives
             ' 350/365, about 0.959.
-            Dim Dose3rdTri As Double = CPork * MaxHNVf * GRAF * L * (EF / 365) * 0.000001
-            Dim Dose0to2 As Double = CPork * MaxHNVeb * GRAF * L * (EF / 365) * 0.000001
-            Dim Dose2to9 As Double = CPork * MaxHNVps * GRAF * L * (EF / 365) * 0.000001
-            Dim Dose2to16 As Double = CPork * MaxHNVbf * GRAF * L * (EF / 365) * 0.000001
-            Dim Dose16to30 As Double = CPork * MaxHNVpsd * GRAF * L * (EF / 365) * 0.000001
-            Dim Dose16to70 As Double = CPork * MaxHNVbfd * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose3rdTri As Double = CPork * IR3rdTri * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose0to2 As Double = CPork * IR0to2 * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose2to9 As Double = CPork * IR2to9 * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose2to16 As Double = CPork * IR2to16 * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose16to30 As Double = CPork * IR16to30 * GRAF * L * (EF / 365) * 0.000001
+            Dim Dose16to70 As Double = CPork * IR16to70 * GRAF * L * (EF / 365) * 0.000001
 
             ' Chronic doses use fixed weights of 2, 14 and 54 out of 70 years, which sum to 1.
             ' They do not depend on the bins or on EF.
-            Dim ChronicDose0to2 As Double = CPork * MaxHNVeb * GRAF * L * 0.000001 * 2 / 70
-            Dim ChronicDose2to16 As Double = CPork * MaxHNVbf * GRAF * L * 0.000001 * 14 / 70
-            Dim ChronicDose16to70 As Double = CPork * MaxHNVbfd * GRAF * L * 0.000001 * 54 / 70
+            Dim ChronicDose0to2 As Double = CPork * IR0to2 * GRAF * L * 0.000001 * 2 / 70
+            Dim ChronicDose2to16 As Double = CPork * IR2to16 * GRAF * L * 0.000001 * 14 / 70
+            Dim ChronicDose16to70 As Double = CPork * IR16to70 * GRAF * L * 0.000001 * 54 / 70
 
             ' MMCancerDose includes the EF fraction, while MMChronicDose does not.
             Dim MMCancerDose As Double = CPork * MMIntakeRate * GRAF * L * (EF / 365) * 0.000001

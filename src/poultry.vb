@@ -14,22 +14,22 @@ Module Poultry
         Const DGO As Single = 0
         Const DSO As Single = 0.02
         Dim EFO As Integer = EF
-        Dim IntakeDSA As Double
-        Dim IntakeDGA As Double
+        Dim SoilUptake As Double
+        Dim CropDeposition As Double
         Dim IntakeDGO As Double
         Dim ConcFa As Double
         Dim ConcAv As Double
         Dim WV92a As Double
-        Dim IntakeWater As Double
+        Dim ConcWater As Double
         Dim DailyDep As Double
 
-        Dim IntakeDairy As Single
-        Dim IntakeBeef As Single
-        Dim IntakePork As Single
-        Dim IntakeChicken As Single
-        Dim IntakeEggs As Single
-        Dim IntakeMilk As Single
-        Dim MMQTY As Single
+        Dim IR2to9 As Single
+        Dim IR0to2 As Single
+        Dim IR2to16 As Single
+        Dim IR3rdTri As Single
+        Dim IR16to30 As Single
+        Dim IR16to70 As Single
+        Dim MMIntakeRate As Single
         Dim TotalF As Integer
 
         'Tier 2 Additions
@@ -47,26 +47,26 @@ Module Poultry
             ' zero, so all results come out zero.
             Select Case IntakePercentile
                 Case "HighEnd"
-                    IntakeChicken = 2.9
-                    IntakeBeef = 10.5
-                    IntakeDairy = 7.8
-                    IntakePork = 2.9
-                    IntakeEggs = 2.9
-                    IntakeMilk = 2.8
+                    IR3rdTri = 2.9
+                    IR0to2 = 10.5
+                    IR2to9 = 7.8
+                    IR2to16 = 2.9
+                    IR16to30 = 2.9
+                    IR16to70 = 2.8
                 Case "Mean"
-                    IntakeChicken = 0.9
-                    IntakeBeef = 2.9
-                    IntakeDairy = 2.2
-                    IntakePork = 0.9
-                    IntakeEggs = 0.9
-                    IntakeMilk = 0.9
+                    IR3rdTri = 0.9
+                    IR0to2 = 2.9
+                    IR2to9 = 2.2
+                    IR2to16 = 0.9
+                    IR16to30 = 0.9
+                    IR16to70 = 0.9
             End Select
 
             Select Case MMIntakePercentile
                 Case "HighEnd"
-                    MMQTY = 2.9
+                    MMIntakeRate = 2.9
                 Case "Mean"
-                    MMQTY = 0.9
+                    MMIntakeRate = 0.9
             End Select
 
             If Tier2 = True Then
@@ -80,20 +80,20 @@ Module Poultry
                             ' non-numeric entries throw, and the run ends with an error. Commas
                             ' cannot serve as decimal separators.
                             Tier2arr = xmlTier2(0)("Chicken").Item("HighEnd").InnerText.Split(",")
-                            IntakeChicken = Tier2arr(0)
-                            IntakeBeef = Tier2arr(1)
-                            IntakeDairy = Tier2arr(2)
-                            IntakePork = Tier2arr(3)
-                            IntakeEggs = Tier2arr(4)
-                            IntakeMilk = Tier2arr(5)
+                            IR3rdTri = Tier2arr(0)
+                            IR0to2 = Tier2arr(1)
+                            IR2to9 = Tier2arr(2)
+                            IR2to16 = Tier2arr(3)
+                            IR16to30 = Tier2arr(4)
+                            IR16to70 = Tier2arr(5)
                         Case "Mean"
                             Tier2arr = xmlTier2(0)("Chicken").Item("Mean").InnerText.Split(",")
-                            IntakeChicken = Tier2arr(0)
-                            IntakeBeef = Tier2arr(1)
-                            IntakeDairy = Tier2arr(2)
-                            IntakePork = Tier2arr(3)
-                            IntakeEggs = Tier2arr(4)
-                            IntakeMilk = Tier2arr(5)
+                            IR3rdTri = Tier2arr(0)
+                            IR0to2 = Tier2arr(1)
+                            IR2to9 = Tier2arr(2)
+                            IR2to16 = Tier2arr(3)
+                            IR16to30 = Tier2arr(4)
+                            IR16to70 = Tier2arr(5)
                     End Select
 
                     'milk
@@ -101,11 +101,11 @@ Module Poultry
                         Case "HighEnd"
                             Tier2arr = xmlTier2(0)("Chicken").Item("HighEnd").InnerText.Split(",")
                             ' The breast-milk quantity reuses the fifth entry of the same list.
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                         Case "Mean"
 
                             Tier2arr = xmlTier2(0)("Chicken").Item("Mean").InnerText.Split(",")
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                     End Select
 
                 End If
@@ -153,41 +153,41 @@ Module Poultry
 
             ' Each crop type adds soil uptake to direct deposition. The deposition factor is about
             ' 0.989 for leafy, 0.49994 for exposed, and zero for protected and root.
-            IntakeDSA = SoilConc * (UF2Leafy)
+            SoilUptake = SoilConc * (UF2Leafy)
             DailyDep = Conc * DepRate * 86400
-            IntakeDGA = DailyDep * 0.2 / 0.2 * (1 - Math.Exp(-4.5))
-            Dim ConcPa As Double = (IntakeDGA) + (IntakeDSA)
+            CropDeposition = DailyDep * 0.2 / 0.2 * (1 - Math.Exp(-4.5))
+            Dim ConcLeafy As Double = (CropDeposition) + (SoilUptake)
 
-            IntakeDSA = SoilConc * (UF2Exposed)
+            SoilUptake = SoilConc * (UF2Exposed)
             DailyDep = Conc * DepRate * 86400
-            IntakeDGA = DailyDep * 0.1 / 0.2 * (1 - Math.Exp(-9))
-            Dim ConcPb As Double = (IntakeDGA) + (IntakeDSA)
+            CropDeposition = DailyDep * 0.1 / 0.2 * (1 - Math.Exp(-9))
+            Dim ConcExposed As Double = (CropDeposition) + (SoilUptake)
 
-            IntakeDSA = SoilConc * (UF2Protected)
+            SoilUptake = SoilConc * (UF2Protected)
             DailyDep = Conc * DepRate * 86400
-            IntakeDGA = DailyDep * 0 / 0.2 * (1 - Math.Exp(-9))
-            Dim ConcPp As Double = (IntakeDGA) + (IntakeDSA)
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Math.Exp(-9))
+            Dim ConcProtected As Double = (CropDeposition) + (SoilUptake)
 
-            IntakeDSA = SoilConc * (UF2Root)
+            SoilUptake = SoilConc * (UF2Root)
             DailyDep = Conc * DepRate * 86400
-            IntakeDGA = DailyDep * 0 / 0.2 * (1 - Math.Exp(-4.5))
-            Dim ConcPr As Double = (IntakeDGA) + (IntakeDSA)
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Math.Exp(-4.5))
+            Dim ConcRoot As Double = (CropDeposition) + (SoilUptake)
 
             ' Only NaN is reset here. A zero WV or VC with nonzero deposition gives Infinity,
             ' which carries through.
-            IntakeWater = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
-            If Double.IsNaN(IntakeWater) = True Then
-                IntakeWater = 0
+            ConcWater = waterConc * DepRate * 86400 * SA * 365 / (WV * VC)
+            If Double.IsNaN(ConcWater) = True Then
+                ConcWater = 0
             End If
 
-            ' Air contributes 0.4 × Conc and water 0.16 × FSW × IntakeWater to BeefD below. WV92a
+            ' Air contributes 0.4 × Conc and water 0.16 × FSW × ConcWater to CPoultry below. WV92a
             ' stays zero.
             ConcFa = uF * Conc
-            ConcAv = Fi * FSW * IntakeWater
+            ConcAv = Fi * FSW * ConcWater
             WV92a = 0
             ' Each crop's concentration is weighted by its feed fraction, while DSA and LFeed
             ' apply to all four.
-            Dim IntakeConc As Double = 1 * DSA * LFeed * ConcPa * FLeafy + 1 * DSA * LFeed * ConcPb * FExposed + 1 * DSA * LFeed * ConcPp * FProtected + 1 * DSA * LFeed * ConcPr * FRoot
+            Dim IntakeConc As Double = 1 * DSA * LFeed * ConcLeafy * FLeafy + 1 * DSA * LFeed * ConcExposed * FExposed + 1 * DSA * LFeed * ConcProtected * FProtected + 1 * DSA * LFeed * ConcRoot * FRoot
 
             IntakeDGO = 0
             ' DGO is zero, so this reduces to LSoil × 0.0026. For example, LSoil 1 gives 0.0026.
@@ -195,42 +195,42 @@ Module Poultry
             Dim IntakeSoilp As Double = ConcSoil * SoilConc
 
             'PER-ANIMAL MEAT AND EGG INTAKES
-            Dim BeefD As Double = ((ConcFa) + (ConcAv) + (IntakeConc) + WV92a + IntakeDGO + IntakeSoilp) * Tco
+            Dim CPoultry As Double = ((ConcFa) + (ConcAv) + (IntakeConc) + WV92a + IntakeDGO + IntakeSoilp) * Tco
             ' VB "/" is floating division, so 350/365 is about 0.959, not 0. The 0.000001 is a
             ' fixed scale shared by every dose.
-            Dim DoseChicken As Double = BeefD * IntakeChicken * GRAF * L * (EFO / 365) * 0.000001
-            Dim DoseBeef As Double = BeefD * IntakeBeef * GRAF * L * (EFO / 365) * 0.000001
-            Dim DoseDairy As Double = BeefD * IntakeDairy * GRAF * L * (EFO / 365) * 0.000001
-            Dim DosePork As Double = BeefD * IntakePork * GRAF * L * (EFO / 365) * 0.000001
-            Dim DoseEggs As Double = BeefD * IntakeEggs * GRAF * L * (EFO / 365) * 0.000001
-            Dim DoseMilk As Double = BeefD * IntakeMilk * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose3rdTri As Double = CPoultry * IR3rdTri * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose0to2 As Double = CPoultry * IR0to2 * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose2to9 As Double = CPoultry * IR2to9 * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose2to16 As Double = CPoultry * IR2to16 * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose16to30 As Double = CPoultry * IR16to30 * GRAF * L * (EFO / 365) * 0.000001
+            Dim Dose16to70 As Double = CPoultry * IR16to70 * GRAF * L * (EFO / 365) * 0.000001
 
             ' The age weights 2, 14 and 54 out of 70 sum to one, making a time-weighted lifetime
             ' average. EFO is not applied here.
-            Dim IntakeBeefa0to2 As Double = BeefD * IntakeBeef * GRAF * L * 0.000001 * 2 / 70
-            Dim IntakeBeefa2to16 As Double = BeefD * IntakePork * GRAF * L * 0.000001 * 14 / 70
-            Dim IntakeBeefa16plus As Double = BeefD * IntakeMilk * GRAF * L * 0.000001 * 54 / 70
+            Dim ChronicDose0to2 As Double = CPoultry * IR0to2 * GRAF * L * 0.000001 * 2 / 70
+            Dim ChronicDose2to16 As Double = CPoultry * IR2to16 * GRAF * L * 0.000001 * 14 / 70
+            Dim ChronicDose16to70 As Double = CPoultry * IR16to70 * GRAF * L * 0.000001 * 54 / 70
 
             ' The cancer-side breast-milk dose includes EFO/365, but the chronic one on the next
             ' statement does not.
-            Dim MMIntakeBeef As Double = BeefD * MMQTY * GRAF * L * (EFO / 365) * 0.000001
+            Dim MMCancerDose As Double = CPoultry * MMIntakeRate * GRAF * L * (EFO / 365) * 0.000001
 
-            Dim MMIntakeBeef2l As Double = BeefD * MMQTY * GRAF * L * 0.000001
+            Dim MMChronicDose As Double = CPoultry * MMIntakeRate * GRAF * L * 0.000001
 
             ' Younger bands carry multipliers 10 and 3 and adults 1, each scaled by its ged value
             ' over 70.
-            Dim CancerRisk As Double = DoseChicken * CPF * 10 * ged3rdTrimester / 70
-            Dim CancerRisk0to2 As Double = DoseBeef * CPF * 10 * ged0to2 / 70
-            Dim CancerRisk2to9 As Double = DoseDairy * CPF * 3 * ged2to9 / 70
-            Dim CancerRisk2to16 As Double = DosePork * CPF * 3 * ged2to16 / 70
-            Dim CancerRisk16to30 As Double = DoseEggs * CPF * 1 * ged16to30 / 70
-            Dim CancerRisk16to70 As Double = DoseMilk * CPF * 1 * ged16to70 / 70
+            Dim CancerRisk3rdTri As Double = Dose3rdTri * CPF * 10 * ged3rdTrimester / 70
+            Dim CancerRisk0to2 As Double = Dose0to2 * CPF * 10 * ged0to2 / 70
+            Dim CancerRisk2to9 As Double = Dose2to9 * CPF * 3 * ged2to9 / 70
+            Dim CancerRisk2to16 As Double = Dose2to16 * CPF * 3 * ged2to16 / 70
+            Dim CancerRisk16to30 As Double = Dose16to30 * CPF * 1 * ged16to30 / 70
+            Dim CancerRisk16to70 As Double = Dose16to70 * CPF * 1 * ged16to70 / 70
 
             Dim poultryResults As New PoultryRisk
-            poultryResults.Cancer = CancerRisk + CancerRisk0to2 + CancerRisk2to9 + CancerRisk2to16 + CancerRisk16to30 + CancerRisk16to70
-            poultryResults.ChronicDose = IntakeBeefa0to2 + IntakeBeefa2to16 + IntakeBeefa16plus
-            poultryResults.MMCancerDose = MMIntakeBeef
-            poultryResults.MMChronicDose = MMIntakeBeef2l
+            poultryResults.Cancer = CancerRisk3rdTri + CancerRisk0to2 + CancerRisk2to9 + CancerRisk2to16 + CancerRisk16to30 + CancerRisk16to70
+            poultryResults.ChronicDose = ChronicDose0to2 + ChronicDose2to16 + ChronicDose16to70
+            poultryResults.MMCancerDose = MMCancerDose
+            poultryResults.MMChronicDose = MMChronicDose
 
             ' NaN totals become zero, but Infinity is kept.
             If Double.IsNaN(poultryResults.Cancer) = True Then
