@@ -10,11 +10,11 @@ Module Crops
                                 ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
                                 ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, _
                                 ByVal HalfLife As Single, ByVal GRAF As Single, ByVal UF2 As Single, ByVal L As Single) As ExposedRisk
-        Dim AcuteSoil, ChronicSoil As Double
+        Dim SoilConc, SoilUptake As Double
         Dim ED As Integer = 350
         Dim TotalRisk As ExposedRisk
         Dim RESIDlo, RESIDas, RESIDa3, RESIDa16, RESIDo30, RESIDo16 As Single
-        Dim PUF, C, GBI, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
+        Dim PUF, C, CropDeposition, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
         Dim MMIntakepercentileDouble As Single
 
         Try
@@ -96,7 +96,7 @@ Module Crops
                 ' every receptor type, workers included.
                 If xmlTier2(0)("EFOn").InnerText = "Y" Then ED = CInt(xmlTier2(0)("EF").InnerText)
             End If
-            ' Default is 25550 days (70 x 365). A Tier 2 Tf of 0 makes Tp 0 and AcuteSoil 0/0. The
+            ' Default is 25550 days (70 x 365). A Tier 2 Tf of 0 makes Tp 0 and SoilConc 0/0. The
             ' resulting NaN spreads through ITP, so all four outputs are reset to 0.
             Dim Tf As Integer = 365 * 70 'Exposure time from soil deposition in days, for exposures to soil itself is assumed to equal extent of the contamination event
 
@@ -116,16 +116,16 @@ Module Crops
 
             ' Equals Tf - (1 - e^(-Lamda*Tf))/Lamda. With HalfLife 10 days and Tf 25550, Lamda =
             ' 0.0693 and Tp = 25550 - 14.4 = 25535.6. When the half-life is long compared with Tf,
-            ' Tp tends to Lamda*Tf^2/2, so Lamda cancels out of AcuteSoil.
+            ' Tp tends to Lamda*Tf^2/2, so Lamda cancels out of SoilConc.
             Dim Tp As Double = ((Math.Exp(-Lamda * Tf) - Math.Exp(-Lamda * 0)) / Lamda) + Tf 'time produced concentration returns to soil, accounts for decay and buildup of crops
 
             ' For a short half-life this tends to C/(Lamda*SD*1333). For a long one it tends to
             ' C*Tf/(2*SD*1333), about C*9.58/SD at the default Tf. An SD of 0 gives Infinity, or
             ' NaN when C is 0, and only NaN is reset below.
-            AcuteSoil = (C * Tp) / (Lamda * SD * 1333 * Tf)
+            SoilConc = (C * Tp) / (Lamda * SD * 1333 * Tf)
 
             ' UF2 scales only the soil term. The direct-deposition term added below is not scaled.
-            ChronicSoil = AcuteSoil * UF2
+            SoilUptake = SoilConc * UF2
 
 
             C = (Conc * DepRate * 86400) 'soil concentration pCi/m2
@@ -133,11 +133,11 @@ Module Crops
             ' The factor here is 0.1/0.2, which halves C. Leafy uses 0.2/0.2, a factor of 1. Root
             ' and Protected use 0, which leaves only the soil term in ITP.
             PUF = (C * 0.1) / 0.2 'pCi/m2
-            ' 1 - e^-9 = 0.99988, so GBI is effectively equal to PUF.
-            GBI = PUF * (1 - Math.Exp(-9))             'pCi/day
+            ' 1 - e^-9 = 0.99988, so CropDeposition is effectively equal to PUF.
+            CropDeposition = PUF * (1 - Math.Exp(-9))             'pCi/day
 
 
-            ITP = GBI + ChronicSoil  'pCi/m2
+            ITP = CropDeposition + SoilUptake  'pCi/m2
 
             'Exposed Fruit
             TOTDOSElifetimeo30 = (ITP * RESIDo30 * GRAF * L * (ED / 365)) * 0.000001 'mrem/yr
@@ -202,9 +202,9 @@ Module Crops
                               ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
                               ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, _
                               ByVal HalfLife As Single, ByVal GRAF As Single, ByVal UF2 As Single, ByVal L As Single) As LeafyRisk
-        Dim AcuteSoil, ChronicSoil As Double
+        Dim SoilConc, SoilUptake As Double
         Dim ED As Integer = 350
-        Dim PUF, C, VLIADOSE, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
+        Dim PUF, C, CropDeposition, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
         Dim RESIDlo, RESIDas, RESIDa3, RESIDa16, RESIDo30, RESIDo16 As Single
         Dim TotalRisk As LeafyRisk
         Dim MMIntakepercentileDouble As Single
@@ -282,7 +282,7 @@ Module Crops
                 ' workers too.
                 If xmlTier2(0)("EFOn").InnerText = "Y" Then ED = CInt(xmlTier2(0)("EF").InnerText)
             End If
-            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in AcuteSoil, and all outputs
+            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in SoilConc, and all outputs
             ' reset to 0.
             Dim Tf As Integer = 365 * 70 'Exposure time from soil deposition in days, for exposures to soil itself is assumed to equal extent of the contamination event
 
@@ -298,9 +298,9 @@ Module Crops
 
             Dim Tp As Double = ((Math.Exp(-Lamda * Tf) - Math.Exp(-Lamda * 0)) / Lamda) + Tf 'time produced concentration returns to soil, accounts for decay and buildup of crops
 
-            AcuteSoil = (C * Tp) / (Lamda * SD * 1333 * Tf)
+            SoilConc = (C * Tp) / (Lamda * SD * 1333 * Tf)
 
-            ChronicSoil = AcuteSoil * UF2
+            SoilUptake = SoilConc * UF2
 
 
             C = (Conc * DepRate * 86400) 'soil concentration pCi/m2
@@ -308,10 +308,10 @@ Module Crops
 
             PUF = (C * 0.2) / 0.2 'pCi/m2
             ' 1 - e^-4.5 = 0.98889, so this term is about 1.1% below PUF.
-            VLIADOSE = PUF * (1 - Math.Exp(-4.5))             'pCi/day
+            CropDeposition = PUF * (1 - Math.Exp(-4.5))             'pCi/day
 
 
-            ITP = VLIADOSE + ChronicSoil  'pCi/m2
+            ITP = CropDeposition + SoilUptake  'pCi/m2
 
             'Exposed Leafy Produce
             TOTDOSElifetimeo30 = (ITP * RESIDo30 * GRAF * L * (ED / 365)) * 0.000001  'mrem/yr
@@ -367,9 +367,9 @@ Module Crops
                              ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
                              ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, _
                              ByVal HalfLife As Single, ByVal GRAF As Single, ByVal UF2 As Single, ByVal L As Single) As RootRisk
-        Dim AcuteSoil, ChronicSoil As Double
+        Dim SoilConc, SoilUptake As Double
         Dim ED As Integer = 350
-        Dim PUF, C, GBI, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
+        Dim PUF, C, CropDeposition, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
         Dim RESIDlo, RESIDas, RESIDa3, RESIDa16, RESIDo30, RESIDo16 As Single
         Dim TotalRisk As RootRisk
         Dim MMIntakepercentileDouble As Single
@@ -444,7 +444,7 @@ Module Crops
                 ' workers too.
                 If xmlTier2(0)("EFOn").InnerText = "Y" Then ED = CInt(xmlTier2(0)("EF").InnerText)
             End If
-            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in AcuteSoil, and all outputs
+            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in SoilConc, and all outputs
             ' reset to 0.
             Dim Tf As Integer = 365 * 70 'Exposure time from soil deposition in days, for exposures to soil itself is assumed to equal extent of the contamination event
 
@@ -460,9 +460,9 @@ Module Crops
 
             Dim Tp As Double = ((Math.Exp(-Lamda * Tf) - Math.Exp(-Lamda * 0)) / Lamda) + Tf 'time produced concentration returns to soil, accounts for decay and buildup of crops
 
-            AcuteSoil = (C * Tp) / (Lamda * SD * 1333 * Tf)
+            SoilConc = (C * Tp) / (Lamda * SD * 1333 * Tf)
 
-            ChronicSoil = AcuteSoil * UF2
+            SoilUptake = SoilConc * UF2
 
 
             C = (Conc * DepRate * 86400) 'soil concentration pCi/m2
@@ -470,10 +470,10 @@ Module Crops
             ' Multiplying by 0 makes PUF 0 for any finite C, so the -4.5 exponent below has no
             ' effect on the result.
             PUF = (C * 0) / 0.2 'pCi/m2
-            GBI = PUF * (1 - Math.Exp(-4.5))             'pCi/day
+            CropDeposition = PUF * (1 - Math.Exp(-4.5))             'pCi/day
 
 
-            ITP = GBI + ChronicSoil  'pCi/m2
+            ITP = CropDeposition + SoilUptake  'pCi/m2
 
             'Exposed root
             TOTDOSElifetimeo30 = (ITP * RESIDo30 * GRAF * L * (ED / 365)) * 0.000001  'mrem/yr
@@ -526,9 +526,9 @@ Module Crops
                                   ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, _
                                   ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, _
                                   ByVal HalfLife As Single, ByVal GRAF As Single, ByVal UF2 As Single, ByVal L As Single) As ProtectedRisk
-        Dim AcuteSoil, ChronicSoil As Double
+        Dim SoilConc, SoilUptake As Double
         Dim ED As Integer = 350
-        Dim PUF, C, GBI, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
+        Dim PUF, C, CropDeposition, ITP, TOTDOSELS, TOTDOSEAS, TOTDOSEA3, TOTDOSEA16, TOTDOSElifetimeo16, TOTDOSELifetimeo30, MMTotDoseLifetimeo16, MMTotDoseLifetimeo30 As Double
         Dim RESIDlo, RESIDas, RESIDa3, RESIDa16, RESIDo30, RESIDo16 As Single
         Dim TotalRisk As ProtectedRisk
         Dim MMIntakepercentileDouble As Single
@@ -603,7 +603,7 @@ Module Crops
                 ' workers too.
                 If xmlTier2(0)("EFOn").InnerText = "Y" Then ED = CInt(xmlTier2(0)("EF").InnerText)
             End If
-            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in AcuteSoil, and all outputs
+            ' Default is 25550 days. A Tier 2 Tf of 0 leads to 0/0 in SoilConc, and all outputs
             ' reset to 0.
             Dim Tf As Integer = 365 * 70 'Exposure time from soil deposition in days, for exposures to soil itself is assumed to equal extent of the contamination event
 
@@ -619,9 +619,9 @@ Module Crops
 
             Dim Tp As Double = ((Math.Exp(-Lamda * Tf) - Math.Exp(-Lamda * 0)) / Lamda) + Tf 'time produced concentration returns to soil, accounts for decay and buildup of crops
 
-            AcuteSoil = (C * Tp) / (Lamda * SD * 1333 * Tf)
+            SoilConc = (C * Tp) / (Lamda * SD * 1333 * Tf)
 
-            ChronicSoil = AcuteSoil * UF2
+            SoilUptake = SoilConc * UF2
 
 
             C = (Conc * DepRate * 86400) 'soil concentration pCi/m2
@@ -629,10 +629,10 @@ Module Crops
             ' Multiplying by 0 makes PUF 0 for any finite C, so the -9 exponent below has no
             ' effect on the result.
             PUF = (C * 0) / 0.2 'pCi/m2
-            GBI = PUF * (1 - Math.Exp(-9))             'pCi/day
+            CropDeposition = PUF * (1 - Math.Exp(-9))             'pCi/day
 
 
-            ITP = GBI + ChronicSoil  'pCi/m2
+            ITP = CropDeposition + SoilUptake  'pCi/m2
 
             'Exposed protected
             TOTDOSElifetimeo30 = (ITP * RESIDo30 * GRAF * L * (ED / 365)) * 0.000001  'mrem/yr

@@ -31,11 +31,11 @@ Module Dermal
         Dim SEC1CentralC As Single
         Dim MM1C As Double
         Dim SECC1 As Double
-        Dim fer As Double
-        Dim DermalSoilDerivedConc As Double
-        Dim FR2 As Double
+        Dim SoilConc As Double
+        Dim DailyDep As Double
+        Dim IntCum As Double
         Dim OutcomeDermal As New DermalRisk
-        Dim TD As Double
+        Dim LambdaS As Double
         Dim Dose3rdTri, Dose0to2, Dose2to9, Dose2to16, Dose16to30, Dose16to70 As Double
         Dim ChronicDose0to2, ChronicDose2to16, ChronicDose16to70 As Double
         Dim Risk3rdTri, Risk0to2, Risk2to9, Risk2to16, Risk16to30, Risk16to70 As Double
@@ -198,40 +198,40 @@ Module Dermal
 
             'Derived Concentration
 
-            DermalSoilDerivedConc = Conc * DepRate * 86400
-            ' Nothing here guards against NaN. A zero HalfLife makes FR2 NaN, which flows through
-            ' fer into every output and is reset to 0 at the end.
-            TD = 0.693 / HalfLife
-            ' This has the same form as the Dairy derived concentration: Tf - (1 - e^(-TD*Tf))/TD.
-            FR2 = (Exp(-TD * Tf) - Exp(-TD * 0)) / TD + Tf
-            fer = DermalSoilDerivedConc * FR2 / (TD * SD * 1333 * Tf)
+            DailyDep = Conc * DepRate * 86400
+            ' Nothing here guards against NaN. A zero HalfLife makes IntCum NaN, which flows through
+            ' SoilConc into every output and is reset to 0 at the end.
+            LambdaS = 0.693 / HalfLife
+            ' This has the same form as in Dairy: Tf - (1 - e^(-LambdaS*Tf))/LambdaS.
+            IntCum = (Exp(-LambdaS * Tf) - Exp(-LambdaS * 0)) / LambdaS + Tf
+            SoilConc = DailyDep * IntCum / (LambdaS * SD * 1333 * Tf)
 
             'Skin Exposure calculation
-            Dose3rdTri = SEC1Central * fer * ABS * 0.000000001 / 365
-            ' Each bin's dose is its mg/m2 factor times fer times ABS times 1e-9, spread over 365
+            Dose3rdTri = SEC1Central * SoilConc * ABS * 0.000000001 / 365
+            ' Each bin's dose is its mg/m2 factor times SoilConc times ABS times 1e-9, spread over 365
             ' days.
-            Dose0to2 = DGM1 * fer * ABS * 0.000000001 / 365
-            Dose2to9 = EPM1 * fer * ABS * 0.000000001 / 365
-            Dose2to16 = PRM1 * fer * ABS * 0.000000001 / 365
-            Dose16to30 = PRM2 * fer * ABS * 0.000000001 / 365
-            Dose16to70 = PRM3 * fer * ABS * 0.000000001 / 365
+            Dose0to2 = DGM1 * SoilConc * ABS * 0.000000001 / 365
+            Dose2to9 = EPM1 * SoilConc * ABS * 0.000000001 / 365
+            Dose2to16 = PRM1 * SoilConc * ABS * 0.000000001 / 365
+            Dose16to30 = PRM2 * SoilConc * ABS * 0.000000001 / 365
+            Dose16to70 = PRM3 * SoilConc * ABS * 0.000000001 / 365
             ' Workers get only the unweighted adult chronic term. Residents get the 2/70, 14/70,
             ' 54/70 split, which sums to 1. Both divide by SABT, 350 unless Tier 2 sets EF.
             If RecType = "Worker" Then
                 ChronicDose0to2 = 0 'child
                 ChronicDose2to16 = 0 'child
-                ChronicDose16to70 = PRM3 * fer * ABS * 0.000000001 / SABT 'adult
+                ChronicDose16to70 = PRM3 * SoilConc * ABS * 0.000000001 / SABT 'adult
             Else
-                ChronicDose0to2 = DGM1 * fer * ABS * 2 / 70 * 0.000000001 / SABT 'child
-                ChronicDose2to16 = PRM1 * fer * ABS * 14 / 70 * 0.000000001 / SABT 'child
-                ChronicDose16to70 = PRM3 * fer * ABS * 54 / 70 * 0.000000001 / SABT 'adult
+                ChronicDose0to2 = DGM1 * SoilConc * ABS * 2 / 70 * 0.000000001 / SABT 'child
+                ChronicDose2to16 = PRM1 * SoilConc * ABS * 14 / 70 * 0.000000001 / SABT 'child
+                ChronicDose16to70 = PRM3 * SoilConc * ABS * 54 / 70 * 0.000000001 / SABT 'adult
             End If
 
             'Calculate Multimedia Dermal Dose
-            MM1C = SEC1CentralC * fer * ABS * 0.000000001 / 365
-            ' Example: SEC1CentralC 2600, fer 1000 and ABS 0.1 give 2.6e-4/350 ≈ 7.4e-7 at the
+            MM1C = SEC1CentralC * SoilConc * ABS * 0.000000001 / 365
+            ' Example: SEC1CentralC 2600, SoilConc 1000 and ABS 0.1 give 2.6e-4/350 ≈ 7.4e-7 at the
             ' default SABT, against MM1C ≈ 7.1e-7 with /365.
-            SECC1 = SEC1CentralC * fer * ABS * 0.000000001 / SABT
+            SECC1 = SEC1CentralC * SoilConc * ABS * 0.000000001 / SABT
 
             ' The age multipliers are 10 for the third trimester and 0–2, 3 for 2–9 and 2–16, and
             ' 1 for adults. Each is scaled by its ged value over 70.
