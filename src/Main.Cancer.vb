@@ -6,14 +6,14 @@ Partial Module Main
     ''' line and a header line.
     ''' </summary>
     Public Sub CancerCalculateRisk()
-        Dim str As String
+        Dim delimiter As String
         Dim inc As Integer = 0
         Dim row As String
 
         ' Any existing file with this name is overwritten. The writer buffers its output, so rows
         ' are complete on disk only after Close.
         Dim outputfile As New System.IO.StreamWriter(OutputPath & "\" & Title & "CancerRisk.csv")
-        str = ","
+        delimiter = ","
         row = "*HARP - HRACalc v" & version & " " & currdate & " - Cancer Risk -" & FileInputName
         outputfile.WriteLine(row)
         ' The column order here must stay in step with the row built for each pollutant below.
@@ -36,7 +36,7 @@ Partial Module Main
                 currentRow = MyReader.ReadFields() 'start reading the text
 
                 'format and write the starting of the output format
-                row2 = currentRow(0).ToString() & str & currentRow(1).ToString() & str & currentRow(2).ToString() & str & currentRow(3).ToString() & str & Chr(34) & currentRow(4).ToString() & Chr(34) & str & Val(currentRow(5)).ToString & str
+                row2 = currentRow(0).ToString() & delimiter & currentRow(1).ToString() & delimiter & currentRow(2).ToString() & delimiter & currentRow(3).ToString() & delimiter & Chr(34) & currentRow(4).ToString() & Chr(34) & delimiter & Val(currentRow(5)).ToString & delimiter
 
                 'pathway concentrations
                 Dim GLCPollAdjUPremYrL1 As Double
@@ -797,7 +797,7 @@ Partial Module Main
                 GLCPollAdjUReceptor = GLCCancerInh + GLCCancerSoil + GLCCancerDermal + GLCCancerMMilk + GLCCancerFish + GLCCancerWater + GLCCancerBeef + GLCCancerDairy + GLCCancerCrop + GLCCancerPig + GLCCancerChick + GLCCancerEgg
 
                 'build the output row
-                row2 = row2 & Format(GLCPollAdjUReceptor, "0.0###e+00").ToString & str & str1 & str & "*" & str & Format(GLCCancerInh, "0.0###e+00").ToString & str & Format(GLCCancerSoil, "0.0###e+00").ToString & str & Format(GLCCancerDermal, "0.0###e+00").ToString & str & Format(GLCCancerMMilk, "0.0###e+00").ToString & str & Format(GLCCancerWater, "0.0###e+00").ToString & str & Format(GLCCancerFish, "0.0###e+00").ToString & str & Format(GLCCancerCrop, "0.0###e+00").ToString & str & Format(GLCCancerBeef, "0.0###e+00").ToString & str & Format(GLCCancerDairy, "0.0###e+00").ToString & str & Format(GLCCancerPig, "0.0###e+00").ToString & str & Format(GLCCancerChick, "0.0###e+00").ToString & str & Format(GLCCancerEgg, "0.0###e+00").ToString & str & firstDriver & str & secondDriver & str & Format(BDFeedGLC, "0.0###e+00").ToString & str & Format(FishGLC, "0.0###e+00").ToString & str & Format(WaterGLC, "0.0###e+00").ToString
+                row2 = row2 & Format(GLCPollAdjUReceptor, "0.0###e+00").ToString & delimiter & str1 & delimiter & "*" & delimiter & Format(GLCCancerInh, "0.0###e+00").ToString & delimiter & Format(GLCCancerSoil, "0.0###e+00").ToString & delimiter & Format(GLCCancerDermal, "0.0###e+00").ToString & delimiter & Format(GLCCancerMMilk, "0.0###e+00").ToString & delimiter & Format(GLCCancerWater, "0.0###e+00").ToString & delimiter & Format(GLCCancerFish, "0.0###e+00").ToString & delimiter & Format(GLCCancerCrop, "0.0###e+00").ToString & delimiter & Format(GLCCancerBeef, "0.0###e+00").ToString & delimiter & Format(GLCCancerDairy, "0.0###e+00").ToString & delimiter & Format(GLCCancerPig, "0.0###e+00").ToString & delimiter & Format(GLCCancerChick, "0.0###e+00").ToString & delimiter & Format(GLCCancerEgg, "0.0###e+00").ToString & delimiter & firstDriver & delimiter & secondDriver & delimiter & Format(BDFeedGLC, "0.0###e+00").ToString & delimiter & Format(FishGLC, "0.0###e+00").ToString & delimiter & Format(WaterGLC, "0.0###e+00").ToString
                 ' The column order must match the header: MMILK comes before WATER in both.
                 ' RISK_SUM adds all twelve pathway risks, with pathways that are off adding zero.
                 ' Numbers use 0.0###e+00, so 1.23456e-6 prints as 1.2346e-06 and zero as 0.0e+00.

@@ -19,9 +19,9 @@ Partial Module Main
         Dim InhRisk_MM, SoilRisk_MM, DermalRisk_MM, WaterRisk_MM, FishRisk_MM, CropRisk_MM, BeefRisk_MM, DairyRisk_MM, PorkRisk_MM, PoultryRisk_MM, EggsRisk_MM As Double
         Dim TotCancerRisk As Double
         Dim SortRef As String
-        Dim FishWater, Verg, VegWater, BackADJx, BackADJy As Double
-        Dim inhs As InhRisk, soils As SoilRisk, dermals As DermalRisk, waters As WaterRisk, fishes As FishRisk, crops As ExposedRisk, leadafs As LeafyRisk, protecteds As ProtectedRisk, roots As RootRisk, beefs As BeefRisk, dairys As DairyRisk, porks As PorkRisk, poultrys As PoultryRisk, eggss As EggsRisk, mothers As Double
-        Const bsae As String = ","
+        Dim FishGLC, BDFeedGLC, WaterGLC, BackADJx, BackADJy As Double
+        Dim inhs As InhRisk, soils As SoilRisk, dermals As DermalRisk, waters As WaterRisk, fishes As FishRisk, crops As ExposedRisk, leafys As LeafyRisk, protecteds As ProtectedRisk, roots As RootRisk, beefs As BeefRisk, dairys As DairyRisk, porks As PorkRisk, poultrys As PoultryRisk, eggss As EggsRisk, mothers As Double
+        Const delimiter As String = ","
         Dim seperate As String
         Dim id As String
         Dim GLCadded As Double
@@ -36,7 +36,7 @@ Partial Module Main
         Dim UniArraycount, UniArrayDercount As Integer
         Dim InhRisk_T, SoilRisk_T, DermalRisk_T, WaterRisk_T, FishRisk_T, CropRisk_T, BeefRisk_T, DairyRisk_T, PorkRisk_T, PoultryRisk_T, EggsRisk_T, MMotherRisk_T As Double
         Dim InhRisk_Tm As Double
-        Dim rinhs As InhRisk, rsoils As SoilRisk, rdermals As DermalRisk, rwaters As WaterRisk, rfishes As FishRisk, rcrops As ExposedRisk, rleadafs As LeafyRisk, rprotecteds As ProtectedRisk, rroots As RootRisk, rbeefs As BeefRisk, rdairys As DairyRisk, rporks As PorkRisk, rpoultrys As PoultryRisk, reggss As EggsRisk, rmothers As Double
+        Dim rinhs As InhRisk, rsoils As SoilRisk, rdermals As DermalRisk, rwaters As WaterRisk, rfishes As FishRisk, rcrops As ExposedRisk, rleafys As LeafyRisk, rprotecteds As ProtectedRisk, rroots As RootRisk, rbeefs As BeefRisk, rdairys As DairyRisk, rporks As PorkRisk, rpoultrys As PoultryRisk, reggss As EggsRisk, rmothers As Double
         Dim RecID As String
         Dim BRef As String
 
@@ -54,8 +54,8 @@ Partial Module Main
         ' There are twenty-five columns, and each detail line must match them one for one. The
         ' pollutant abbreviation is written inside double quotes so that a comma in it does not
         ' split the column.
-        SortRef = "REC" & bsae & "GRP" & bsae & "NETID" & bsae & "X" & bsae & "Y" & bsae & "CONC" & bsae & "POLID" & bsae & "POLABBREV" & bsae & "RISK_SUM" & bsae & "SCENARIO" & bsae & "DETAILS" & bsae & "INH_RISK" & bsae & "SOIL_RISK" & bsae & "DERMAL_RISK" & bsae & "MMILK_RISK" & bsae & "WATER_RISK" & bsae & "FISH_RISK" & bsae &
-            "CROP_RISK" & bsae & "BEEF_RISK" & bsae & "DAIRY_RISK" & bsae & "PIG_RISK" & bsae & "CHICKEN_RISK" & bsae & "EGG_RISK" & bsae & "1ST_DRIVER" & bsae & "2ND_DRIVER" 'create the heard for the file
+        SortRef = "REC" & delimiter & "GRP" & delimiter & "NETID" & delimiter & "X" & delimiter & "Y" & delimiter & "CONC" & delimiter & "POLID" & delimiter & "POLABBREV" & delimiter & "RISK_SUM" & delimiter & "SCENARIO" & delimiter & "DETAILS" & delimiter & "INH_RISK" & delimiter & "SOIL_RISK" & delimiter & "DERMAL_RISK" & delimiter & "MMILK_RISK" & delimiter & "WATER_RISK" & delimiter & "FISH_RISK" & delimiter &
+            "CROP_RISK" & delimiter & "BEEF_RISK" & delimiter & "DAIRY_RISK" & delimiter & "PIG_RISK" & delimiter & "CHICKEN_RISK" & delimiter & "EGG_RISK" & delimiter & "1ST_DRIVER" & delimiter & "2ND_DRIVER" 'create the heard for the file
         fila.WriteLine(SortRef) 'write out the header
         'Create array to save the cancer risk spectre for each variabloe (as columns) for each receptor (as rows)
         ReDim CRArray(TotalRec - 1, 18)
@@ -111,9 +111,9 @@ Partial Module Main
                         BRef = RTrim(Mid(SourceLine, 100, 8))
                         ' These water and vegetation values depend only on the pollutant. They are
                         ' the same for every receptor in this file.
-                        VegWater = CDbl(rectArrayPathway(CRi + 2, 2))
-                        FishWater = CDbl(rectArrayPathway(CRi + 2, 3))
-                        Verg = CDbl(rectArrayPathway(CRi + 2, 4))
+                        WaterGLC = CDbl(rectArrayPathway(CRi + 2, 2))
+                        FishGLC = CDbl(rectArrayPathway(CRi + 2, 3))
+                        BDFeedGLC = CDbl(rectArrayPathway(CRi + 2, 4))
 
                         'Start writing the data into the file
                         'Write the receptor's coordinates
@@ -185,13 +185,13 @@ Partial Module Main
                         End If
 
                         If FlagWater = True Then 'Calculate the water risk if appropriate
-                            waters = Water.WaterCalc(FlagTier2, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, IntakePercentile, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
+                            waters = Water.WaterCalc(FlagTier2, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, IntakePercentile, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
                             WaterRisk_T = waters.Cancer 'water cancer risk
                             WaterRisk_MM = waters.MMCancerDose 'water cancer risk if modeled mother
                         End If
 
                         If FlagFish = True Then 'Calculate the fish risk if appropriate
-                            fishes = Fish.FishCalc(FlagTier2, FishWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, IntakePercentile, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
+                            fishes = Fish.FishCalc(FlagTier2, FishGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, IntakePercentile, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
                             FishRisk_T = fishes.Cancer 'fish cancer risk
                             FishRisk_MM = fishes.MMCancerDose 'fish cancer risk if modeled mother
                         End If
@@ -201,39 +201,39 @@ Partial Module Main
                             ' produce results. Each uses its own rectArrayPol column, 66, 65, 68
                             ' and 67.
                             crops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                            leadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                            leafys = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
                             roots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
                             protecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
-                            CropRisk_T = crops.Cancer + leadafs.Cancer + roots.Cancer + protecteds.Cancer 'returned total crop cancer risk
-                            CropRisk_MM = crops.MMCancerDose + leadafs.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
+                            CropRisk_T = crops.Cancer + leafys.Cancer + roots.Cancer + protecteds.Cancer 'returned total crop cancer risk
+                            CropRisk_MM = crops.MMCancerDose + leafys.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                         End If
 
                         If FlagBeef = True Then 'Calulate the beef related risk if appropriate
-                            beefs = Beef.BeefCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
+                            beefs = Beef.BeefCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
                             BeefRisk_T = beefs.Cancer 'beef total cancer risk
                             BeefRisk_MM = beefs.MMCancerDose 'beef total cancer risk if modeled mother
                         End If
 
                         If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                            dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                            dairys = Dairy.DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                             DairyRisk_T = dairys.Cancer 'dairy total cancer risk
                             DairyRisk_MM = dairys.MMCancerDose 'dariy total cancer risk if modeled mother
                         End If
 
                         If FlagPig = True Then 'Calculate the pork related risk if appropriate
-                            porks = Pork.PorkCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                            porks = Pork.PorkCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
                             PorkRisk_T = porks.Cancer 'pork total cancer risk
                             PorkRisk_MM = porks.MMCancerDose ' pork total cancer risk if modeled mothr
                         End If
 
                         If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                            poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
+                            poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                             PoultryRisk_T = poultrys.Cancer 'poultry total cancer risk
                             PoultryRisk_MM = poultrys.MMCancerDose 'poultry total cancer risk if modeled mother
                         End If
 
                         If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                            eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
+                            eggss = Eggs.EggsCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, IntakePercentile, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                             EggsRisk_T = eggss.Cancer 'egg total cancer risk
                             EggsRisk_MM = eggss.MMCancerDose 'egg total cancer risk if modeled mother
                         End If
@@ -368,45 +368,45 @@ Partial Module Main
                                 End If
 
                                 If FlagWater = True Then 'Calculate the water related risk if water is selected
-                                    waters = Water.WaterCalc(FlagTier2, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, Derived_NO.Water, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
+                                    waters = Water.WaterCalc(FlagTier2, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, Derived_NO.Water, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
                                     WaterRisk_MM = waters.MMCancerDose
                                 End If
 
                                 If FlagFish = True Then 'Calculate the fish related risk if fish is selected
-                                    fishes = Fish.FishCalc(FlagTier2, FishWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, Derived_NO.Fish, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
+                                    fishes = Fish.FishCalc(FlagTier2, FishGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, IntakePercentile, Derived_NO.Fish, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
                                     FishRisk_MM = fishes.MMCancerDose
                                 End If
 
                                 If FlagCrop = True Then 'Calculate the crop related risks if appropriate
                                     crops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                                    leadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                                    leafys = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
                                     roots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
                                     protecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected)
-                                    CropRisk_MM = crops.MMCancerDose + leadafs.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
+                                    CropRisk_MM = crops.MMCancerDose + leafys.MMCancerDose + roots.MMCancerDose + protecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                                 End If
 
                                 If FlagBeef = True Then 'Calulate the beef related risk if appropriate
-                                    beefs = Beef.BeefCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Beef, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
+                                    beefs = Beef.BeefCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Beef, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
                                     BeefRisk_MM = beefs.MMCancerDose
                                 End If
 
                                 If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                                    dairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                                    dairys = Dairy.DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                                     DairyRisk_MM = dairys.MMCancerDose
                                 End If
 
                                 If FlagPig = True Then 'Calculate the pork related risk if appropriate
-                                    porks = Pork.PorkCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Pig, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                    porks = Pork.PorkCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Pig, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
                                     PorkRisk_MM = porks.MMCancerDose
                                 End If
 
                                 If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                                    poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
+                                    poultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                                     PoultryRisk_MM = poultrys.MMCancerDose
                                 End If
 
                                 If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                                    eggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
+                                    eggss = Eggs.EggsCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, IntakePercentile, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                                     EggsRisk_MM = eggss.MMCancerDose
                                 End If
 
@@ -539,52 +539,52 @@ Partial Module Main
                             End If
 
                             If FlagWater = True Then 'Calculate the water related risk if water is selected
-                                rwaters = Water.WaterCalc(FlagTier2, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, Derived.Water, Derived_NO.Water, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
+                                rwaters = Water.WaterCalc(FlagTier2, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, Derived.Water, Derived_NO.Water, HWaterSA, HWaterVolume, HWaterVolYear, HWaterFraction)
                                 WaterRisk_T = rwaters.Cancer
                                 WaterRisk_MM = rwaters.MMCancerDose
                             End If
 
                             If FlagFish = True Then 'Calculate the fish related risk if fish is selected
-                                rfishes = Fish.FishCalc(FlagTier2, FishWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, Derived.Fish, Derived_NO.Fish, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
+                                rfishes = Fish.FishCalc(FlagTier2, FishGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, Deposition, Derived.Fish, Derived_NO.Fish, FWaterSA, FWaterVolume, FWaterVolYear, FWaterFraction, Val(rectArrayPol(CRi + 2, 76)))
                                 FishRisk_T = rfishes.Cancer
                                 FishRisk_MM = rfishes.MMCancerDose
                             End If
 
                             If FlagCrop = True Then 'Calculate the crop related risks if appropriate
                                 rcrops = ExposedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 66)), HExposed) 'Calculates the cancer risk for exposed produce
-                                rleadafs = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
+                                rleafys = LeafyCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 65)), HLeafy) 'Calculates the cancer risk for leafy produce
                                 rroots = RootCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 68)), HRoot) 'Calculates the cancer risk for root produce
                                 rprotecteds = ProtectedCalc(FlagTier2, GLCadded, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Crop, Derived_NO.Crop, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), Val(rectArrayPol(CRi + 2, 67)), HProtected) 'Calculates the cancer risk for protectedecc produce
-                                CropRisk_T = rcrops.Cancer + rleadafs.Cancer + rroots.Cancer + rprotecteds.Cancer
-                                CropRisk_MM = rcrops.MMCancerDose + rleadafs.MMCancerDose + rroots.MMCancerDose + rprotecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
+                                CropRisk_T = rcrops.Cancer + rleafys.Cancer + rroots.Cancer + rprotecteds.Cancer
+                                CropRisk_MM = rcrops.MMCancerDose + rleafys.MMCancerDose + rroots.MMCancerDose + rprotecteds.MMCancerDose 'returned total crop cancer risk if modeled mother
                             End If
 
                             If FlagBeef = True Then 'Calulate the beef related risk if appropriate
-                                rbeefs = Beef.BeefCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Beef, Derived_NO.Beef, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
+                                rbeefs = Beef.BeefCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Beef, Derived_NO.Beef, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, BWaterFraction, 0, BGrazingFraction, HBeef, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 72)))
                                 BeefRisk_T = rbeefs.Cancer
                                 BeefRisk_MM = rbeefs.MMCancerDose
                             End If
 
                             If FlagDairy = True Then 'calculate the dairy related risk if appropriate
-                                rdairys = Dairy.DairyCalc(FlagTier2, Verg, Verg, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Dairy, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
+                                rdairys = Dairy.DairyCalc(FlagTier2, BDFeedGLC, BDFeedGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Dairy, Derived_NO.Dairy, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), BDWaterSA, BDWaterVolume, BDWaterVolYear, DWaterFraction, 0, DGrazingFraction, HDairy, Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 69)))
                                 DairyRisk_T = rdairys.Cancer
                                 DairyRisk_MM = rdairys.MMCancerDose
                             End If
 
                             If FlagPig = True Then 'Calculate the pork related risk if appropriate
-                                rporks = Pork.PorkCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Pig, Derived_NO.Pig, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
+                                rporks = Pork.PorkCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Pig, Derived_NO.Pig, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, PWaterFraction, PFOnsiteFeed, PFGround, HPork, Val(rectArrayPol(CRi + 2, 73)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), PFLeafy, PFExposed, PFProtected, PFRoot)
                                 PorkRisk_T = rporks.Cancer
                                 PorkRisk_MM = rporks.MMCancerDose
                             End If
 
                             If FlagChicken = True Then 'Calculate the broiler related risk if appropriate
-                                rpoultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Chick, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
+                                rpoultrys = Poultry.PoultryCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Chick, Derived_NO.Chick, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, CWaterFraction, CFOnsiteFeed, CFGround, HPoultry, Val(rectArrayPol(CRi + 2, 71)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), CFLeafy, CFExposed, CFProtected, CFRoot)
                                 PoultryRisk_T = rpoultrys.Cancer
                                 PoultryRisk_MM = rpoultrys.MMCancerDose
                             End If
 
                             If FlagEgg = True Then 'Calculate the egg related risk if appropriate
-                                reggss = Eggs.EggsCalc(FlagTier2, GLCadded, VegWater, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Egg, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
+                                reggss = Eggs.EggsCalc(FlagTier2, GLCadded, WaterGLC, Val(rectArrayPol(CRi + 2, 4)), RecType, CalcMethod, WorkerEF, 0.15F, Deposition, Derived.Egg, Derived_NO.Egg, Val(rectArrayPol(CRi + 2, 74)), Val(rectArrayPol(CRi + 2, 75)), PCWaterSA, PCWaterVolume, PCWaterVolYear, EWaterFraction, EFOnsiteFeed, EFGround, HEggs, Val(rectArrayPol(CRi + 2, 70)), Val(rectArrayPol(CRi + 2, 65)), Val(rectArrayPol(CRi + 2, 66)), Val(rectArrayPol(CRi + 2, 67)), Val(rectArrayPol(CRi + 2, 68)), EFLeafy, EFExposed, EFProtected, EFRoot)
                                 EggsRisk_T = reggss.Cancer
                                 EggsRisk_MM = reggss.MMCancerDose
                             End If
@@ -678,8 +678,8 @@ Partial Module Main
             seperate = ","
             line = "*HARP - HRACalc v" & version & " " & currdate & " - Cancer Risk - " & FileInputName
             fila.WriteLine(line) 'Write out the version, time, and file inputs to the top of the file
-            SortRef = "REC" & bsae & "GRP" & bsae & "NETID" & bsae & "X" & bsae & "Y" & bsae & "RISK_SUM" & bsae & "SCENARIO" & bsae & "INH_RISK" & bsae & "SOIL_RISK" & bsae & "DERMAL_RISK" & bsae & "MMILK_RISK" & bsae & "WATER_RISK" & bsae & "FISH_RISK" & bsae &
-        "CROP_RISK" & bsae & "BEEF_RISK" & bsae & "DAIRY_RISK" & bsae & "PIG_RISK" & bsae & "CHICKEN_RISK" & bsae & "EGG_RISK"
+            SortRef = "REC" & delimiter & "GRP" & delimiter & "NETID" & delimiter & "X" & delimiter & "Y" & delimiter & "RISK_SUM" & delimiter & "SCENARIO" & delimiter & "INH_RISK" & delimiter & "SOIL_RISK" & delimiter & "DERMAL_RISK" & delimiter & "MMILK_RISK" & delimiter & "WATER_RISK" & delimiter & "FISH_RISK" & delimiter &
+        "CROP_RISK" & delimiter & "BEEF_RISK" & delimiter & "DAIRY_RISK" & delimiter & "PIG_RISK" & delimiter & "CHICKEN_RISK" & delimiter & "EGG_RISK"
             fila.WriteLine(SortRef)
             ' When appending, the title and header are not written again, so that a single header
             ' row covers every source's rows.
@@ -690,8 +690,8 @@ Partial Module Main
                 If SrcName <> "All" Then
                     fila2.WriteLine(line)
                 End If
-                SortRef = "SRC" & bsae & "REC" & bsae & "GRP" & bsae & "NETID" & bsae & "X" & bsae & "Y" & bsae & "RISK_SUM" & bsae & "SCENARIO" & bsae & "INH_RISK" & bsae & "SOIL_RISK" & bsae & "DERMAL_RISK" & bsae & "MMILK_RISK" & bsae & "WATER_RISK" & bsae & "FISH_RISK" & bsae &
-    "CROP_RISK" & bsae & "BEEF_RISK" & bsae & "DAIRY_RISK" & bsae & "PIG_RISK" & bsae & "CHICKEN_RISK" & bsae & "EGG_RISK"
+                SortRef = "SRC" & delimiter & "REC" & delimiter & "GRP" & delimiter & "NETID" & delimiter & "X" & delimiter & "Y" & delimiter & "RISK_SUM" & delimiter & "SCENARIO" & delimiter & "INH_RISK" & delimiter & "SOIL_RISK" & delimiter & "DERMAL_RISK" & delimiter & "MMILK_RISK" & delimiter & "WATER_RISK" & delimiter & "FISH_RISK" & delimiter &
+    "CROP_RISK" & delimiter & "BEEF_RISK" & delimiter & "DAIRY_RISK" & delimiter & "PIG_RISK" & delimiter & "CHICKEN_RISK" & delimiter & "EGG_RISK"
 
                 If SrcName <> "All" Then
                     fila2.WriteLine(SortRef)

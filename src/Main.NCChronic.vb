@@ -11,7 +11,7 @@ Partial Module Main
     ''' HighEnd, and only that result is written.
     ''' </summary>
     Sub NCChronicCalculateRisk()
-        Dim evar, buffer As String
+        Dim evar, delimiter As String
         ' These doses are declared once for the whole call and never reset per row. A pathway
         ' whose flag is off keeps whatever value it already held, which is zero unless an earlier
         ' row set it.
@@ -74,7 +74,7 @@ Partial Module Main
         Dim DIntake As DIntakeP
 
         Dim m As Integer = 0
-        buffer = ","
+        delimiter = ","
         ' Opening by path creates the file or overwrites an existing one of the same name.
         Dim riskfile As New System.IO.StreamWriter(OutputPath & "\" & Title & "NCChronicRisk.csv")
 
@@ -111,9 +111,9 @@ Partial Module Main
                 ' Fields 0 to 3 are copied as read and field 4 is wrapped in quotes, so only field
                 ' 4 may hold a comma. A comma in any other field would shift every later column.
                 ' Field 5 goes through Val, so CONC shows 0 for non-numeric text.
-                evar = currentRow(0).ToString & buffer & currentRow(1).ToString & buffer & currentRow(2).ToString _
-                    & buffer & currentRow(3).ToString & buffer & """" & currentRow(4).ToString & """" & buffer _
-                    & Val(currentRow(5)).ToString & buffer
+                evar = currentRow(0).ToString & delimiter & currentRow(1).ToString & delimiter & currentRow(2).ToString _
+                    & delimiter & currentRow(3).ToString & delimiter & """" & currentRow(4).ToString & """" & delimiter _
+                    & Val(currentRow(5)).ToString & delimiter
 
                 ' ASoilDose is column 5 of the input row times column 77 of the paired pollutant
                 ' row; column 6 is not read. Example: 2.0 times 0.5 gives 1.0. This value is
@@ -1145,20 +1145,20 @@ Partial Module Main
                 ' SCENARIO joins CalcMethod, ScenarioInfo and ScenarioUD with no separator between
                 ' them.
                 peracute = "NonCancerChronic" & CalcMethod & ScenarioInfo & ScenarioUD
-                evar = evar & peracute & buffer
+                evar = evar & peracute & delimiter
                 ' The format 0.0###e+00 always keeps one decimal and a signed exponent of at least
                 ' two digits: 2 prints as 2.0e+00 and 0.000123 as 1.23e-04.
-                evar = evar & Format(ChronicCNS.CV, "0.0###e+00").ToString & buffer & Format(ChronicCNS.CNS, "0.0###e+00").ToString & buffer & Format(ChronicCNS.IMMUN, "0.0###e+00").ToString & buffer & Format(ChronicCNS.KIDNEY, "0.0###e+00").ToString & buffer
-                evar = evar & Format(ChronicCNS.GILV, "0.0###e+00").ToString & buffer & Format(ChronicCNS.REPRODEVEL, "0.0###e+00").ToString & buffer & Format(ChronicCNS.RESP, "0.0###e+00").ToString & buffer
-                evar = evar & Format(ChronicCNS.SKIN, "0.0###e+00").ToString & buffer & Format(ChronicCNS.EYE, "0.0###e+00").ToString & buffer & Format(ChronicCNS.BONETEETH, "0.0###e+00").ToString & buffer
-                evar = evar & Format(ChronicCNS.ENDO, "0.0###e+00").ToString & buffer & Format(ChronicCNS.BLOOD, "0.0###e+00").ToString & buffer & Format(ChronicCNS.ODOR, "0.0###e+00").ToString & buffer & Format(ChronicCNS.GENERAL, "0.0###e+00").ToString & buffer
+                evar = evar & Format(ChronicCNS.CV, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.CNS, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.IMMUN, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.KIDNEY, "0.0###e+00").ToString & delimiter
+                evar = evar & Format(ChronicCNS.GILV, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.REPRODEVEL, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.RESP, "0.0###e+00").ToString & delimiter
+                evar = evar & Format(ChronicCNS.SKIN, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.EYE, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.BONETEETH, "0.0###e+00").ToString & delimiter
+                evar = evar & Format(ChronicCNS.ENDO, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.BLOOD, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.ODOR, "0.0###e+00").ToString & delimiter & Format(ChronicCNS.GENERAL, "0.0###e+00").ToString & delimiter
                 ' DETAILS is always *, and INH_CONC holds ASoilDose. MMILK_DOSE is the only dose
                 ' column that carries the mother's-milk value.
-                evar = evar & "*" & buffer & Format(ASoilDose, "0.0###e+00") & buffer & Format(MMSoilDose, "0.0###e+00").ToString & buffer & Format(MMDermalDose, "0.0###e+00").ToString & buffer _
-                    & Format(MMMMilkDosePM, "0.0###e+00").ToString & buffer & Format(MMWaterDose, "0.0###e+00").ToString & buffer & Format(MMFishDose, "0.0###e+00").ToString & buffer _
-                    & Format(ACropDose, "0.0###e+00").ToString & buffer & Format(beefd, "0.0###e+00").ToString & buffer & Format(dairyd, "0.0###e+00").ToString & buffer _
-                    & Format(MMPorkDose, "0.0###e+00").ToString & buffer & Format(MMChickenDose, "0.0###e+00").ToString & buffer & Format(MMEggDose, "0.0###e+00").ToString & buffer _
-                    & "INHALATION" & buffer & driv3 & buffer & driv2 & buffer & Format(ADermalDose, "0.0###e+00").ToString & buffer & Format(AFishDose, "0.0###e+00").ToString & buffer & Format(AWaterDose, "0.0###e+00").ToString
+                evar = evar & "*" & delimiter & Format(ASoilDose, "0.0###e+00") & delimiter & Format(MMSoilDose, "0.0###e+00").ToString & delimiter & Format(MMDermalDose, "0.0###e+00").ToString & delimiter _
+                    & Format(MMMMilkDosePM, "0.0###e+00").ToString & delimiter & Format(MMWaterDose, "0.0###e+00").ToString & delimiter & Format(MMFishDose, "0.0###e+00").ToString & delimiter _
+                    & Format(ACropDose, "0.0###e+00").ToString & delimiter & Format(beefd, "0.0###e+00").ToString & delimiter & Format(dairyd, "0.0###e+00").ToString & delimiter _
+                    & Format(MMPorkDose, "0.0###e+00").ToString & delimiter & Format(MMChickenDose, "0.0###e+00").ToString & delimiter & Format(MMEggDose, "0.0###e+00").ToString & delimiter _
+                    & "INHALATION" & delimiter & driv3 & delimiter & driv2 & delimiter & Format(ADermalDose, "0.0###e+00").ToString & delimiter & Format(AFishDose, "0.0###e+00").ToString & delimiter & Format(AWaterDose, "0.0###e+00").ToString
                 ' One line is written for every input row, including rows with zero concentration.
                 riskfile.WriteLine(evar)
                 ' m advances once per parsed row, which keeps the next row paired with pollutant
