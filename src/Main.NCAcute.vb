@@ -9,10 +9,10 @@ Partial Module Main
         Dim fields() As String
         Dim i As Integer
         Dim DelimChar As String
-        Dim chronicDose As Double
+        Dim AcuteGLC As Double
         Dim HIs As TOHIs
         Dim THQs As TOHQinh
-        Dim Referen_In As Single
+        Dim AcuteREL As Single
         Dim ScenarioName As String
 
         i = 0
@@ -42,7 +42,7 @@ Partial Module Main
                 ' Input line i is paired with pollutant-table row i+2, so the GLC list must be in
                 ' the same pollutant order as that table. Column 77 scales the concentration, e.g.
                 ' 10 × 0.5 = 5. Val gives 0 for a blank or non-numeric cell.
-                chronicDose = Val(fields(6)) * Val(rectArrayPol(i + 2, 77))
+                AcuteGLC = Val(fields(6)) * Val(rectArrayPol(i + 2, 77))
                 'Default GLC false
                 THQs.CV = False
                 THQs.CNS = False
@@ -109,62 +109,62 @@ Partial Module Main
                 ' Each hazard quotient is the scaled concentration divided by the acute reference
                 ' value in column 5, e.g. 5 / 2 = 2.5. A reference value of 0 makes every flagged
                 ' organ Infinity, or NaN when the concentration is also 0.
-                Referen_In = Val(rectArrayPol(i + 2, 5)) 'ACUTE
+                AcuteREL = Val(rectArrayPol(i + 2, 5)) 'ACUTE
 
                 If THQs.CV Then
-                    HIs.CV = chronicDose / Referen_In
+                    HIs.CV = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.CNS Then
-                    HIs.CNS = chronicDose / Referen_In
+                    HIs.CNS = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.IMMUN Then
-                    HIs.IMMUN = chronicDose / Referen_In
+                    HIs.IMMUN = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.KIDNEY Then
-                    HIs.KIDNEY = chronicDose / Referen_In
+                    HIs.KIDNEY = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.GILV Then
-                    HIs.GILV = chronicDose / Referen_In
+                    HIs.GILV = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.REPRODEVEL Then
-                    HIs.REPRODEVEL = chronicDose / Referen_In
+                    HIs.REPRODEVEL = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.RESP Then
-                    HIs.RESP = chronicDose / Referen_In
+                    HIs.RESP = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.SKIN Then
-                    HIs.SKIN = chronicDose / Referen_In
+                    HIs.SKIN = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.EYE Then
-                    HIs.EYE = chronicDose / Referen_In
+                    HIs.EYE = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.BONETEETH Then
-                    HIs.BONETEETH = chronicDose / Referen_In
+                    HIs.BONETEETH = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.ENDO Then
-                    HIs.ENDO = chronicDose / Referen_In
+                    HIs.ENDO = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.BLOOD Then
-                    HIs.BLOOD = chronicDose / Referen_In
+                    HIs.BLOOD = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.ODOR Then
-                    HIs.ODOR = chronicDose / Referen_In
+                    HIs.ODOR = AcuteGLC / AcuteREL
                 End If
 
                 If THQs.GENERAL Then
-                    HIs.GENERAL = chronicDose / Referen_In
+                    HIs.GENERAL = AcuteGLC / AcuteREL
                 End If
                 ScenarioName = "NonCancerAcute" + ScenarioUD
                 Tline = Tline + ScenarioName + DelimChar 'scenario

@@ -22,14 +22,14 @@ Partial Module Main
                 ' line with fewer than six fields raises an IndexOutOfRangeException. Val turns
                 ' non-numeric concentration text into 0.
                 CalcRiskLine = currentRow(0).ToString & delimiter & currentRow(1).ToString & delimiter & currentRow(2).ToString & delimiter & currentRow(3).ToString & delimiter & Chr(34) & currentRow(4).ToString & Chr(34) & delimiter & Val(currentRow(5)).ToString & delimiter
-                Dim dblEmissionRate8HrAvg As Double
+                Dim GLC8Hr As Double
                 ' The concentration in field 5 is scaled by column 77 of the pollutant table row
                 ' index + 2. The Nth line of the GLC list pairs with table row N + 2, so both must
                 ' list pollutants in the same order. Every line read is treated as data, so the
                 ' GLC list has no header row.
-                dblEmissionRate8HrAvg = Val(currentRow(5)) * Val(rectArrayPol(index + 2, 77))
+                GLC8Hr = Val(currentRow(5)) * Val(rectArrayPol(index + 2, 77))
 
-                Dim dblReleaseFactorConversion As Single
+                Dim REL8Hr As Single
                 Dim dbl As TOHQinh
                 ' Locals declared in a VB loop body without an initializer keep their value from
                 ' the previous pass. These resets stop one pollutant's flags carrying into the
@@ -112,50 +112,50 @@ Partial Module Main
                 TOH.GENERAL = 0
                 ' Column 79 is the divisor for every organ system. Floating-point division by zero
                 ' does not throw here: it writes Infinity, or NaN when the numerator is also 0.
-                dblReleaseFactorConversion = CSng(Val(rectArrayPol(index + 2, 79)))
+                REL8Hr = CSng(Val(rectArrayPol(index + 2, 79)))
                 If dbl.CV Then
                     ' Example: concentration 2.0, column 77 = 0.5, column 79 = 0.1 and
                     ' GLCAdjFactor = 1 give 2.0 * 0.5 / 0.1 * 1 = 10.
-                    TOH.CV = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.CV = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.CNS Then
-                    TOH.CNS = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.CNS = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.IMMUN Then
-                    TOH.IMMUN = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.IMMUN = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.KIDNEY Then
-                    TOH.KIDNEY = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.KIDNEY = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.GILV Then
-                    TOH.GILV = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.GILV = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.REPRODEVEL Then
-                    TOH.REPRODEVEL = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.REPRODEVEL = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.RESP Then
-                    TOH.RESP = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.RESP = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.SKIN Then
-                    TOH.SKIN = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.SKIN = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.EYE Then
-                    TOH.EYE = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.EYE = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.BONETEETH Then
-                    TOH.BONETEETH = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.BONETEETH = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.ENDO Then
-                    TOH.ENDO = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.ENDO = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.BLOOD Then
-                    TOH.BLOOD = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.BLOOD = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.ODOR Then
-                    TOH.ODOR = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.ODOR = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
                 If dbl.GENERAL Then
-                    TOH.GENERAL = dblEmissionRate8HrAvg / dblReleaseFactorConversion * GLCAdjFactor
+                    TOH.GENERAL = GLC8Hr / REL8Hr * GLCAdjFactor
                 End If
 
                 Dim scenarioud8Hr = "NonCancer8HrChronic" & ScenarioUD

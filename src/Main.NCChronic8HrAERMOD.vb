@@ -28,7 +28,7 @@ Partial Module Main
 
             Dim X As Double, Y As Double
             Dim RECORD As String
-            Dim LocID As String, Multval As Single
+            Dim LocID As String, REL8Hr As Single
             tRiskRec = 0
             delimiter1 = ","
 
@@ -153,24 +153,24 @@ Partial Module Main
 
                         ' Val returns 0 for non-numeric text. A zero divisor then gives an
                         ' infinite or NaN Double rather than an exception. Example: Conc 3.0,
-                        ' Multval 60, GLCAdjFactor 1 gives 0.05 for each flagged organ and 0 for
+                        ' REL8Hr 60, GLCAdjFactor 1 gives 0.05 for each flagged organ and 0 for
                         ' the rest.
-                        Multval = Val(rectArrayPol(SrcNum + 2, 79))
+                        REL8Hr = Val(rectArrayPol(SrcNum + 2, 79))
 
-                        If TOHQ.CV = True Then TOHI.CV = Conc / Multval * GLCAdjFactor
-                        If TOHQ.CNS = True Then TOHI.CNS = Conc / Multval * GLCAdjFactor
-                        If TOHQ.IMMUN = True Then TOHI.IMMUN = Conc / Multval * GLCAdjFactor
-                        If TOHQ.KIDNEY = True Then TOHI.KIDNEY = Conc / Multval * GLCAdjFactor
-                        If TOHQ.GILV = True Then TOHI.GILV = Conc / Multval * GLCAdjFactor
-                        If TOHQ.REPRODEVEL = True Then TOHI.REPRODEVEL = Conc / Multval * GLCAdjFactor
-                        If TOHQ.RESP = True Then TOHI.RESP = Conc / Multval * GLCAdjFactor
-                        If TOHQ.SKIN = True Then TOHI.SKIN = Conc / Multval * GLCAdjFactor
-                        If TOHQ.EYE = True Then TOHI.EYE = Conc / Multval * GLCAdjFactor
-                        If TOHQ.BONETEETH = True Then TOHI.BONETEETH = Conc / Multval * GLCAdjFactor
-                        If TOHQ.ENDO = True Then TOHI.ENDO = Conc / Multval * GLCAdjFactor
-                        If TOHQ.BLOOD = True Then TOHI.BLOOD = Conc / Multval * GLCAdjFactor
-                        If TOHQ.ODOR = True Then TOHI.ODOR = Conc / Multval * GLCAdjFactor
-                        If TOHQ.GENERAL = True Then TOHI.GENERAL = Conc / Multval * GLCAdjFactor
+                        If TOHQ.CV = True Then TOHI.CV = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.CNS = True Then TOHI.CNS = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.IMMUN = True Then TOHI.IMMUN = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.KIDNEY = True Then TOHI.KIDNEY = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.GILV = True Then TOHI.GILV = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.REPRODEVEL = True Then TOHI.REPRODEVEL = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.RESP = True Then TOHI.RESP = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.SKIN = True Then TOHI.SKIN = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.EYE = True Then TOHI.EYE = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.BONETEETH = True Then TOHI.BONETEETH = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.ENDO = True Then TOHI.ENDO = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.BLOOD = True Then TOHI.BLOOD = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.ODOR = True Then TOHI.ODOR = Conc / REL8Hr * GLCAdjFactor
+                        If TOHQ.GENERAL = True Then TOHI.GENERAL = Conc / REL8Hr * GLCAdjFactor
 
                         ScenarioName = "NonCancer8HrChronic" & ScenarioUD
                         outstring = outstring & ScenarioName & delimiter1
