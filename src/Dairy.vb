@@ -158,7 +158,7 @@ Module Dairy
             If Double.IsNaN(IntCum) Then IntCum = 0 'divide by zero
 
             'Ingestion rate of soil in pasture feed
-            SoilConc = ((DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf))
+            SoilConc = (DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf)
             If Double.IsNaN(SoilConc) Then SoilConc = 0 'divide by zero
 
             SoilUptake = SoilConc * UF2
@@ -167,7 +167,7 @@ Module Dairy
             DailyDep = pastConc * DepRate * 86400 'ug/m2/day
             ' The factor 0.7/0.2*(1 - e^-4.5) ≈ 3.5*0.989 ≈ 3.46, so CropDeposition is about 3.46
             ' times the daily deposition.
-            CropDeposition = DailyDep * 0.7 / 0.2 * (1 - (Exp(-4.5)))
+            CropDeposition = DailyDep * 0.7 / 0.2 * (1 - Exp(-4.5))
 
             ConcPasture = CropDeposition + SoilUptake
 

@@ -157,7 +157,7 @@ Module Eggs
             IntCum = (Exp(-LambdaS * Tf) - Exp(-LambdaS * 0)) / LambdaS + Tf
 
             'Incidental Soil Ingestion Rate
-            SoilConc = ((DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf))   'mg/day
+            SoilConc = (DailyDep * IntCum) / (LambdaS * SD * 1333 * Tf)   'mg/day
 
 
 
@@ -166,14 +166,14 @@ Module Eggs
             ' All four vegetable stages share SoilConc and differ only in the uptake factor and
             ' the deposition factor. For leafy the factor is 0.2/0.2*(1 - e^-4.5) ≈ 0.989.
             DailyDep = Conc * DepRate * 86400 'ug/m2/day
-            CropDeposition = DailyDep * 0.2 / 0.2 * (1 - (Exp(-4.5)))
+            CropDeposition = DailyDep * 0.2 / 0.2 * (1 - Exp(-4.5))
             LeafyIntake = CropDeposition + SoilUptake
 
             'Incidental Soil Ingestion Rate Based on 'Fully Exposed' Vegetables
             SoilUptake = SoilConc * UF2Exposed 'mg/day
             DailyDep = Conc * DepRate * 86400
             ' The exposed factor is 0.1/0.2*(1 - e^-9) ≈ 0.500.
-            CropDeposition = DailyDep * 0.1 / 0.2 * (1 - (Exp(-9)))
+            CropDeposition = DailyDep * 0.1 / 0.2 * (1 - Exp(-9))
             ExposedIntake = CropDeposition + SoilUptake
 
 
@@ -182,13 +182,13 @@ Module Eggs
             DailyDep = Conc * DepRate * 86400
             ' The deposition factor is 0 for protected and root stages, so their intake is the
             ' uptake term alone.
-            CropDeposition = DailyDep * 0 / 0.2 * (1 - (Exp(-9)))
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Exp(-9))
             ProtectedIntake = CropDeposition + SoilUptake
 
             'Incidental Soil Ingestion Rate Based on Root Vegetables 'Root'
             SoilUptake = SoilConc * UF2Root 'mg/day
             DailyDep = Conc * DepRate * 86400
-            CropDeposition = DailyDep * 0 / 0.2 * (1 - (Exp(-4.5)))
+            CropDeposition = DailyDep * 0 / 0.2 * (1 - Exp(-4.5))
             RootIntake = CropDeposition + SoilUptake
 
 

@@ -103,7 +103,7 @@ Partial Module Main
                     ' PollutantNum 10 gives NumRow 9, so rows 0 to 9 are filled: ten rows of five
                     ' fields.
                     NumRow = xmlPollutantNum(0).InnerText - 1
-                    intvar = (NumRow)
+                    intvar = NumRow
                     ReDim Preserve rectArrayGLCs(intvar, 4)
                     Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(GLCList)
                         MyReader.TextFieldType = FileIO.FieldType.Delimited
@@ -117,7 +117,7 @@ Partial Module Main
                             For intI = 0 To intvar
                                 Dim currentRow As String() = MyReader.ReadFields()
                                 For intCol = 0 To 4
-                                    rectArrayGLCs(intI, intCol) = (currentRow(intCol))
+                                    rectArrayGLCs(intI, intCol) = currentRow(intCol)
                                 Next
                             Next
                         End While
@@ -147,7 +147,7 @@ Partial Module Main
                 Dim intI, intvar, intCol As Integer
                 Dim NumRow As Double
                 NumRow = xmlPollutantNum(0).InnerText + 1
-                intvar = (NumRow)
+                intvar = NumRow
                 ' ReDim Preserve may change only the last bound of a two-dimensional array. The
                 ' row bound must therefore equal any bound this array already has. PollutantNum 10
                 ' gives NumRow 11, so rows 0 to 11 are filled: twelve rows of 97 fields (columns 0
@@ -160,7 +160,7 @@ Partial Module Main
                         For intI = 0 To intvar
                             Dim currentRow As String() = MyReader.ReadFields()
                             For intCol = 0 To 96
-                                rectArrayPol(intI, intCol) = (currentRow(intCol))
+                                rectArrayPol(intI, intCol) = currentRow(intCol)
                             Next
                         Next
                     End While
@@ -192,7 +192,7 @@ Partial Module Main
                         ' Same row count as the pollutant list: PollutantNum 10 gives twelve rows,
                         ' here of five fields.
                         NumRow = xmlPollutantNum(0).InnerText + 1
-                        intvar = (NumRow)
+                        intvar = NumRow
                         ReDim Preserve rectArrayPathway(intvar, 4)
                         Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(PathwayRec)
                             MyReader.TextFieldType = FileIO.FieldType.Delimited
@@ -201,7 +201,7 @@ Partial Module Main
                                 For intI = 0 To intvar
                                     Dim currentRow As String() = MyReader.ReadFields()
                                     For intCol = 0 To 4
-                                        rectArrayPathway(intI, intCol) = (currentRow(intCol))
+                                        rectArrayPathway(intI, intCol) = currentRow(intCol)
                                     Next
                                 Next
                             End While
@@ -222,7 +222,7 @@ Partial Module Main
                 Dim intvar As Integer
                 Dim NumRow As Double
                 NumRow = xmlPollutantNum(0).InnerText + 1
-                intvar = (NumRow)
+                intvar = NumRow
                 ReDim Preserve rectArrayPathway(intvar, 4)
                 Dim strParam As List(Of String)
                 For i = 0 To intvar
@@ -266,7 +266,7 @@ Partial Module Main
         'Check if using unofficial database (Tier2)
         Tier2WWC = xmlTier2(0).Item("WhatWasChanged").InnerText
         Dim Tier2Str As String
-        Tier2Str = Tier2WWC.ToString
+        Tier2Str = Tier2WWC
         Tier2Str = Left(Tier2Str, 34)
         ' Left returns the whole string when it is shorter than 34 characters. Comparing the first
         ' 34 characters, the length of the marker, makes this a case-sensitive prefix test, so any

@@ -153,25 +153,25 @@ Module Poultry
 
             ' Each crop type adds soil uptake to direct deposition. The deposition factor is about
             ' 0.989 for leafy, 0.49994 for exposed, and zero for protected and root.
-            SoilUptake = SoilConc * (UF2Leafy)
+            SoilUptake = SoilConc * UF2Leafy
             DailyDep = Conc * DepRate * 86400
             CropDeposition = DailyDep * 0.2 / 0.2 * (1 - Math.Exp(-4.5))
-            Dim ConcLeafy As Double = (CropDeposition) + (SoilUptake)
+            Dim ConcLeafy As Double = CropDeposition + SoilUptake
 
-            SoilUptake = SoilConc * (UF2Exposed)
+            SoilUptake = SoilConc * UF2Exposed
             DailyDep = Conc * DepRate * 86400
             CropDeposition = DailyDep * 0.1 / 0.2 * (1 - Math.Exp(-9))
-            Dim ConcExposed As Double = (CropDeposition) + (SoilUptake)
+            Dim ConcExposed As Double = CropDeposition + SoilUptake
 
-            SoilUptake = SoilConc * (UF2Protected)
+            SoilUptake = SoilConc * UF2Protected
             DailyDep = Conc * DepRate * 86400
             CropDeposition = DailyDep * 0 / 0.2 * (1 - Math.Exp(-9))
-            Dim ConcProtected As Double = (CropDeposition) + (SoilUptake)
+            Dim ConcProtected As Double = CropDeposition + SoilUptake
 
-            SoilUptake = SoilConc * (UF2Root)
+            SoilUptake = SoilConc * UF2Root
             DailyDep = Conc * DepRate * 86400
             CropDeposition = DailyDep * 0 / 0.2 * (1 - Math.Exp(-4.5))
-            Dim ConcRoot As Double = (CropDeposition) + (SoilUptake)
+            Dim ConcRoot As Double = CropDeposition + SoilUptake
 
             ' Only NaN is reset here. A zero WV or VC with nonzero deposition gives Infinity,
             ' which carries through.
@@ -195,7 +195,7 @@ Module Poultry
             Dim IntakeSoilp As Double = ConcSoil * SoilConc
 
             'PER-ANIMAL MEAT AND EGG INTAKES
-            Dim CPoultry As Double = ((ConcFa) + (ConcAv) + (IntakeConc) + WV92a + IntakeDGO + IntakeSoilp) * Tco
+            Dim CPoultry As Double = (ConcFa + ConcAv + IntakeConc + WV92a + IntakeDGO + IntakeSoilp) * Tco
             ' VB "/" is floating division, so 350/365 is about 0.959, not 0. The 0.000001 is a
             ' fixed scale shared by every dose.
             Dim Dose3rdTri As Double = CPoultry * IR3rdTri * GRAF * L * (EFO / 365) * 0.000001
