@@ -226,9 +226,7 @@ Partial Module Main
                 ReDim Preserve rectArrayPathway(intvar, 4)
                 Dim strParam As List(Of String)
                 For i = 0 To intvar
-                    Dim TempString As String
-                    TempString = "0,0,0,0,0"
-                    strParam = New List(Of String)(TempString.Split(","c))
+                    strParam = New List(Of String)("0,0,0,0,0".Split(","c))
                     For j = 0 To 4
                         rectArrayPathway(i, j) = strParam.Item(j)
                     Next
@@ -266,8 +264,7 @@ Partial Module Main
         'Check if using unofficial database (Tier2)
         Tier2WWC = xmlTier2(0).Item("WhatWasChanged").InnerText
         Dim Tier2Str As String
-        Tier2Str = Tier2WWC
-        Tier2Str = Left(Tier2Str, 34)
+        Tier2Str = Left(Tier2WWC, 34)
         ' Left returns the whole string when it is shorter than 34 characters. Comparing the first
         ' 34 characters, the length of the marker, makes this a case-sensitive prefix test, so any
         ' text may follow the marker.
