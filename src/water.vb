@@ -11,17 +11,17 @@ Module Water
         Const Intakeraw As Single = 1
         Dim EFO As Integer = EF
 
-        Dim IntakeWaterChAvg As Single
-        Dim IntakeWater3rdTrimester As Single
-        Dim IntakeWater0to2 As Single
-        Dim IntakeWater2to16 As Single
-        Dim IntakeWater2to9 As Single
-        Dim IntakeWater16to30 As Single
-        Dim MMQTY As Single
-        Dim IntakeWater As Double
+        Dim IR3rdTri As Single
+        Dim IR0to2 As Single
+        Dim IR2to9 As Single
+        Dim IR2to16 As Single
+        Dim IR16to30 As Single
+        Dim IR16to70 As Single
+        Dim MMIntakeRate As Single
+        Dim ConcWater As Double
 
-        Dim MMIntake As Double
-        Dim MMlifetime As Double
+        Dim MMCancerDose As Double
+        Dim MMChronicDose As Double
 
         Dim Tier2arr() As String
 
@@ -33,33 +33,31 @@ Module Water
             End If
 
 
-            ' Matching is exact. An unknown percentile leaves every intake at zero. The six rates
-            ' are, in order, those of the 3rd trimester, 0-2, 2-9, 2-16, 16-30 and 16-70, as in the
-            ' Tier 2 list, so most names are one band off; the sums below use each for its band.
+            ' Matching is exact. An unknown percentile leaves every intake at zero.
             Select Case IntakePercentile
                 Case "HighEnd"
-                    IntakeWaterChAvg = 47
-                    IntakeWater3rdTrimester = 196
-                    IntakeWater0to2 = 66
-                    IntakeWater2to16 = 61
-                    IntakeWater2to9 = 47
-                    IntakeWater16to30 = 45
+                    IR3rdTri = 47
+                    IR0to2 = 196
+                    IR2to9 = 66
+                    IR2to16 = 61
+                    IR16to30 = 47
+                    IR16to70 = 45
 
                 Case "Mean"
-                    IntakeWaterChAvg = 18
-                    IntakeWater3rdTrimester = 113
-                    IntakeWater0to2 = 26
-                    IntakeWater2to16 = 24
-                    IntakeWater2to9 = 18
-                    IntakeWater16to30 = 18
+                    IR3rdTri = 18
+                    IR0to2 = 113
+                    IR2to9 = 26
+                    IR2to16 = 24
+                    IR16to30 = 18
+                    IR16to70 = 18
 
             End Select
 
             Select Case MMIntakePercentile
                 Case "HighEnd"
-                    MMQTY = 47
+                    MMIntakeRate = 47
                 Case "Mean"
-                    MMQTY = 18
+                    MMIntakeRate = 18
             End Select
 
             If Tier2 = True Then
@@ -72,21 +70,21 @@ Module Water
                             ' Needs six comma-separated numbers. Too few or non-numeric entries
                             ' throw, and the run ends with an error.
                             Tier2arr = xmlTier2(0)("Water").Item("HighEnd").InnerText.Split(",")
-                            IntakeWaterChAvg = Tier2arr(0)
-                            IntakeWater3rdTrimester = Tier2arr(1)
-                            IntakeWater0to2 = Tier2arr(2)
-                            IntakeWater2to16 = Tier2arr(3)
-                            IntakeWater2to9 = Tier2arr(4)
-                            IntakeWater16to30 = Tier2arr(5)
+                            IR3rdTri = Tier2arr(0)
+                            IR0to2 = Tier2arr(1)
+                            IR2to9 = Tier2arr(2)
+                            IR2to16 = Tier2arr(3)
+                            IR16to30 = Tier2arr(4)
+                            IR16to70 = Tier2arr(5)
 
                         Case "Mean"
                             Tier2arr = xmlTier2(0)("Water").Item("Mean").InnerText.Split(",")
-                            IntakeWaterChAvg = Tier2arr(0)
-                            IntakeWater3rdTrimester = Tier2arr(1)
-                            IntakeWater0to2 = Tier2arr(2)
-                            IntakeWater2to16 = Tier2arr(3)
-                            IntakeWater2to9 = Tier2arr(4)
-                            IntakeWater16to30 = Tier2arr(5)
+                            IR3rdTri = Tier2arr(0)
+                            IR0to2 = Tier2arr(1)
+                            IR2to9 = Tier2arr(2)
+                            IR2to16 = Tier2arr(3)
+                            IR16to30 = Tier2arr(4)
+                            IR16to70 = Tier2arr(5)
 
                     End Select
 
@@ -94,10 +92,10 @@ Module Water
                         Case "HighEnd"
                             Tier2arr = xmlTier2(0)("Water").Item("HighEnd").InnerText.Split(",")
                             ' The breast-milk quantity reuses the fifth entry of the same list.
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                         Case "Mean"
                             Tier2arr = xmlTier2(0)("Water").Item("Mean").InnerText.Split(",")
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                     End Select
 
                 End If
@@ -110,41 +108,41 @@ Module Water
 
             ' For example, Conc 1, DepRate 0.01, SA 1000, WV 1000000 and VC 1 give 864 × 1000 ×
             ' 365 / 1000000 = 315.36. A zero WV or VC gives Infinity or NaN.
-            IntakeWater = Conc * DepRate * 86400 * SA * 365 / (WV * VC)
+            ConcWater = Conc * DepRate * 86400 * SA * 365 / (WV * VC)
 
-            Dim WaterDoseChAvg As Double = IntakeWater * IntakeWaterChAvg * Intakeraw * Fdw * (EFO / 365) * 0.000001
-            Dim WaterDose3rdTrimester As Double = IntakeWater * IntakeWater3rdTrimester * Intakeraw * Fdw * (EFO / 365) * 0.000001
-            Dim WaterDose0to2 As Double = IntakeWater * IntakeWater0to2 * Intakeraw * Fdw * (EFO / 365) * 0.000001
-            Dim WaterDose2to16 As Double = IntakeWater * IntakeWater2to16 * Intakeraw * Fdw * (EFO / 365) * 0.000001
-            Dim WaterDose2to9 As Double = IntakeWater * IntakeWater2to9 * Intakeraw * Fdw * (EFO / 365) * 0.000001
-            Dim WaterDose16to30 As Double = IntakeWater * IntakeWater16to30 * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose3rdTri As Double = ConcWater * IR3rdTri * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose0to2 As Double = ConcWater * IR0to2 * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose2to9 As Double = ConcWater * IR2to9 * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose2to16 As Double = ConcWater * IR2to16 * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose16to30 As Double = ConcWater * IR16to30 * Intakeraw * Fdw * (EFO / 365) * 0.000001
+            Dim Dose16to70 As Double = ConcWater * IR16to70 * Intakeraw * Fdw * (EFO / 365) * 0.000001
 
             ' The age weights 2, 14 and 54 over 70 sum to one. EFO is left out of the chronic
             ' dose.
-            Dim IntakeWaterNC As Double = IntakeWater * IntakeWater3rdTrimester * Intakeraw * Fdw * 0.000001 * 2 / 70
-            Dim IntakeWater2to16NC As Double = IntakeWater * IntakeWater2to16 * Intakeraw * Fdw * 0.000001 * 14 / 70
-            Dim IntakeWater16plusNC As Double = IntakeWater * IntakeWater16to30 * Intakeraw * Fdw * 0.000001 * 54 / 70
+            Dim ChronicDose0to2 As Double = ConcWater * IR0to2 * Intakeraw * Fdw * 0.000001 * 2 / 70
+            Dim ChronicDose2to16 As Double = ConcWater * IR2to16 * Intakeraw * Fdw * 0.000001 * 14 / 70
+            Dim ChronicDose16to70 As Double = ConcWater * IR16to70 * Intakeraw * Fdw * 0.000001 * 54 / 70
 
             ' The cancer-side breast-milk dose includes EFO/365, but the lifetime form on the next
             ' statement does not.
-            MMIntake = IntakeWater * MMQTY * 1 * Fdw * (EFO / 365) * 0.000001
+            MMCancerDose = ConcWater * MMIntakeRate * 1 * Fdw * (EFO / 365) * 0.000001
 
-            MMlifetime = IntakeWater * MMQTY * 1 * Fdw * 0.000001
+            MMChronicDose = ConcWater * MMIntakeRate * 1 * Fdw * 0.000001
 
             ' Younger bands use multipliers 10 and 3 and adults 1, each scaled by its ged value
             ' over 70.
-            Dim CancerRisk3rdTrimester As Double = WaterDoseChAvg * CPF * 10 * ged3rdTrimester / 70
-            Dim CancerRisk0to2 As Double = WaterDose3rdTrimester * CPF * 10 * ged0to2 / 70
-            Dim CancerRisk2to9 As Double = WaterDose0to2 * CPF * 3 * ged2to9 / 70
-            Dim CancerRisk2to16 As Double = WaterDose2to16 * CPF * 3 * ged2to16 / 70
-            Dim CancerRisk16to30 As Double = WaterDose2to9 * CPF * 1 * ged16to30 / 70
-            Dim CancerRisk16to70 As Double = WaterDose16to30 * CPF * 1 * ged16to70 / 70
+            Dim CancerRisk3rdTrimester As Double = Dose3rdTri * CPF * 10 * ged3rdTrimester / 70
+            Dim CancerRisk0to2 As Double = Dose0to2 * CPF * 10 * ged0to2 / 70
+            Dim CancerRisk2to9 As Double = Dose2to9 * CPF * 3 * ged2to9 / 70
+            Dim CancerRisk2to16 As Double = Dose2to16 * CPF * 3 * ged2to16 / 70
+            Dim CancerRisk16to30 As Double = Dose16to30 * CPF * 1 * ged16to30 / 70
+            Dim CancerRisk16to70 As Double = Dose16to70 * CPF * 1 * ged16to70 / 70
 
             Dim waterResults As New WaterRisk
             waterResults.Cancer = CancerRisk3rdTrimester + CancerRisk0to2 + CancerRisk2to9 + CancerRisk2to16 + CancerRisk16to30 + CancerRisk16to70
-            waterResults.ChronicDose = IntakeWaterNC + IntakeWater2to16NC + IntakeWater16plusNC
-            waterResults.MMCancerDose = MMIntake
-            waterResults.MMChronicDose = MMlifetime
+            waterResults.ChronicDose = ChronicDose0to2 + ChronicDose2to16 + ChronicDose16to70
+            waterResults.MMCancerDose = MMCancerDose
+            waterResults.MMChronicDose = MMChronicDose
 
             ' Only NaN is reset to zero, and Infinity is returned as is.
             If Double.IsNaN(waterResults.Cancer) = True Then
