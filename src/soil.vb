@@ -7,10 +7,10 @@ Module Soil
     Public Function SoilCalc(ByVal Tier2 As Boolean, ByVal Conc As Double, ByVal CPF As Single, ByVal RecType As String, ByVal CalcType As String, ByVal WorkerEF As Single, ByVal SD As Single, ByVal DepRate As Single, ByVal IntakePercentile As String, ByVal MMIntakePercentile As String, ByVal HalfLife As Single, ByVal GRAF As Single) As SoilRisk
 
         Dim EFO As Integer = 350
-        Dim IntakeSoilChrAvg As Single
+        Dim IntakeSoil3rdTri As Single
         Dim IntakeSoil0to2 As Single
-        Dim IntakeSoil2to16 As Single
         Dim IntakeSoil2to9 As Single
+        Dim IntakeSoil2to16 As Single
         Dim IntakeSoil16to30 As Single
         Dim IntakeSoil16to70 As Single
         Dim MMQTY As Single
@@ -38,22 +38,20 @@ Module Soil
             End If
 
 
-            ' Matching is exact. An unknown percentile leaves all intakes at zero. In the Tier 2
-            ' list's order (3rd trimester, 0-2, 2-9, 2-16, 16-30, 16-70), IntakeSoil2to16 holds the
-            ' 2-9 rate and IntakeSoil2to9 the 2-16 rate, and the sums below use them so.
+            ' Matching is exact. An unknown percentile leaves all intakes at zero.
             Select Case IntakePercentile
                 Case "HighEnd"
-                    IntakeSoilChrAvg = 3
+                    IntakeSoil3rdTri = 3
                     IntakeSoil0to2 = 40
-                    IntakeSoil2to16 = 20
-                    IntakeSoil2to9 = 10
+                    IntakeSoil2to9 = 20
+                    IntakeSoil2to16 = 10
                     IntakeSoil16to30 = 3
                     IntakeSoil16to70 = 3
                 Case "Mean"
-                    IntakeSoilChrAvg = 0.7
+                    IntakeSoil3rdTri = 0.7
                     IntakeSoil0to2 = 20
-                    IntakeSoil2to16 = 5
-                    IntakeSoil2to9 = 3
+                    IntakeSoil2to9 = 5
+                    IntakeSoil2to16 = 3
                     IntakeSoil16to30 = 0.7
                     IntakeSoil16to70 = 0.6
             End Select
@@ -75,19 +73,19 @@ Module Soil
                             ' Needs six comma-separated numbers. Missing or non-numeric entries
                             ' throw, and the run ends with an error.
                             Tier2arr = xmlTier2(0)("Soil").Item("HighEnd").InnerText.Split(",")
-                            IntakeSoilChrAvg = Tier2arr(0)
+                            IntakeSoil3rdTri = Tier2arr(0)
                             IntakeSoil0to2 = Tier2arr(1)
-                            IntakeSoil2to16 = Tier2arr(2)
-                            IntakeSoil2to9 = Tier2arr(3)
+                            IntakeSoil2to9 = Tier2arr(2)
+                            IntakeSoil2to16 = Tier2arr(3)
                             IntakeSoil16to30 = Tier2arr(4)
                             IntakeSoil16to70 = Tier2arr(5)
 
                         Case "Mean"
                             Tier2arr = xmlTier2(0)("Soil").Item("Mean").InnerText.Split(",")
-                            IntakeSoilChrAvg = Tier2arr(0)
+                            IntakeSoil3rdTri = Tier2arr(0)
                             IntakeSoil0to2 = Tier2arr(1)
-                            IntakeSoil2to16 = Tier2arr(2)
-                            IntakeSoil2to9 = Tier2arr(3)
+                            IntakeSoil2to9 = Tier2arr(2)
+                            IntakeSoil2to16 = Tier2arr(3)
                             IntakeSoil16to30 = Tier2arr(4)
                             IntakeSoil16to70 = Tier2arr(5)
 
@@ -133,10 +131,10 @@ Module Soil
             ' Time-averaged soil concentration over TotalF days. A zero HalfLife makes λ infinite,
             ' and with a positive SD this becomes zero.
             SoilConc = DailyDep * IntCum / (LambdaS * SD * 1333 * TotalF)
-            Dim SoilDoseChrAvg As Double = SoilConc * GRAF * IntakeSoilChrAvg * (EFO / 365) * 0.000000001
+            Dim SoilDose3rdTri As Double = SoilConc * GRAF * IntakeSoil3rdTri * (EFO / 365) * 0.000000001
             Dim SoilDose0to2 As Double = SoilConc * GRAF * IntakeSoil0to2 * (EFO / 365) * 0.000000001
-            Dim SoilDose2to16 As Double = SoilConc * GRAF * IntakeSoil2to16 * (EFO / 365) * 0.000000001
             Dim SoilDose2to9 As Double = SoilConc * GRAF * IntakeSoil2to9 * (EFO / 365) * 0.000000001
+            Dim SoilDose2to16 As Double = SoilConc * GRAF * IntakeSoil2to16 * (EFO / 365) * 0.000000001
             Dim SoilDose16to30 As Double = SoilConc * GRAF * IntakeSoil16to30 * (EFO / 365) * 0.000000001
             Dim SoilDose16to70 As Double = SoilConc * GRAF * IntakeSoil16to70 * (EFO / 365) * 0.000000001
 
@@ -154,7 +152,7 @@ Module Soil
                     ' The weights 2, 14 and 54 over 70 sum to one, giving a time-weighted lifetime
                     ' average without EFO.
                     IntakeSoilNC = SoilConc * GRAF * IntakeSoil0to2 * 0.000000001 * 2 / 70
-                    IntakeSoilNC2to16 = SoilConc * GRAF * IntakeSoil2to9 * 0.000000001 * 14 / 70
+                    IntakeSoilNC2to16 = SoilConc * GRAF * IntakeSoil2to16 * 0.000000001 * 14 / 70
                     IntakeSoilworker = SoilConc * GRAF * IntakeSoil16to70 * 0.000000001 * 54 / 70
             End Select
 
@@ -164,19 +162,19 @@ Module Soil
             Dim MMlifetime As Double = SoilConc * GRAF * MMQTY * 0.000000001
 
             ' Multipliers 10, 3 and 1 apply by age band, each scaled by its ged value over 70.
-            Dim CancerRisk0to2 As Double = SoilDoseChrAvg * CPF * 10 * ged3rdTrimester / 70
+            Dim CancerRisk3rdTri As Double = SoilDose3rdTri * CPF * 10 * ged3rdTrimester / 70
 
             Dim Cancer0to2 As Double = SoilDose0to2 * CPF * 10 * ged0to2 / 70
 
-            Dim Cancer2to9 As Double = (SoilDose2to16 * CPF * 3 * ged2to9 / 70)
+            Dim Cancer2to9 As Double = SoilDose2to9 * CPF * 3 * ged2to9 / 70
 
-            Dim Cancer2to16 As Double = SoilDose2to9 * CPF * 3 * ged2to16 / 70
+            Dim Cancer2to16 As Double = SoilDose2to16 * CPF * 3 * ged2to16 / 70
 
             Dim CancerRisk16to30 As Double = SoilDose16to30 * CPF * 1 * ged16to30 / 70
             Dim CancerRisk16to70 As Double = SoilDose16to70 * CPF * 1 * ged16to70 / 70
 
             Dim soilResults As New SoilRisk
-            soilResults.Cancer = CancerRisk0to2 + Cancer0to2 + Cancer2to9 + Cancer2to16 + CancerRisk16to30 + CancerRisk16to70
+            soilResults.Cancer = CancerRisk3rdTri + Cancer0to2 + Cancer2to9 + Cancer2to16 + CancerRisk16to30 + CancerRisk16to70
             soilResults.ChronicDose = IntakeSoilNC + IntakeSoilNC2to16 + IntakeSoilworker
             soilResults.MMCancerDose = MMIntake
             soilResults.MMChronicDose = MMlifetime
