@@ -13,7 +13,7 @@ Module Soil
         Dim IntakeSoil2to16 As Single
         Dim IntakeSoil16to30 As Single
         Dim IntakeSoil16to70 As Single
-        Dim MMQTY As Single
+        Dim MMIntakeRate As Single
         Dim TotalF As Integer
         Dim DailyDep As Double
         Dim SoilConc As Double
@@ -58,9 +58,9 @@ Module Soil
 
             Select Case MMIntakePercentile
                 Case "HighEnd"
-                    MMQTY = 3
+                    MMIntakeRate = 3
                 Case "Mean"
-                    MMQTY = 0.7
+                    MMIntakeRate = 0.7
             End Select
 
             'TIER2 ADDS
@@ -95,10 +95,10 @@ Module Soil
                         Case "HighEnd"
                             Tier2arr = xmlTier2(0)("Soil").Item("HighEnd").InnerText.Split(",")
                             ' The breast-milk quantity takes the fifth entry of the same list.
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                         Case "Mean"
                             Tier2arr = xmlTier2(0)("Soil").Item("Mean").InnerText.Split(",")
-                            MMQTY = Tier2arr(4)
+                            MMIntakeRate = Tier2arr(4)
                     End Select
 
                 End If
@@ -157,9 +157,9 @@ Module Soil
             End Select
 
             ' The breast-milk cancer dose includes EFO/365, but the lifetime form below omits it.
-            MMIntake = (SoilConc * GRAF * MMQTY * (EFO / 365) * 0.000000001)
+            MMIntake = (SoilConc * GRAF * MMIntakeRate * (EFO / 365) * 0.000000001)
 
-            Dim MMlifetime As Double = SoilConc * GRAF * MMQTY * 0.000000001
+            Dim MMlifetime As Double = SoilConc * GRAF * MMIntakeRate * 0.000000001
 
             ' Multipliers 10, 3 and 1 apply by age band, each scaled by its ged value over 70.
             Dim CancerRisk3rdTri As Double = SoilDose3rdTri * CPF * 10 * ged3rdTrimester / 70
