@@ -148,12 +148,12 @@ Module Dairy
             ' see section of background document on agricultural/home food pathways
 
             DailyDep = pastConc * DepRate * 86400 ' ug/m2/day
-            ' A zero HalfLife makes LambdaS infinite rather than NaN. Exp(-LambdaS * 0) is then NaN, so
-            ' IntCum falls to 0 below.
+            ' A zero HalfLife makes LambdaS infinite rather than NaN. Exp(-LambdaS * 0) is then
+            ' NaN, so IntCum falls to 0 below.
             LambdaS = 0.693 / HalfLife
             If Double.IsNaN(LambdaS) Then LambdaS = 0 'divide by zero
-            ' This equals Tf - (1 - e^(-LambdaS*Tf))/LambdaS. For example, HalfLife = 0.693*Tf gives LambdaS*Tf =
-            ' 1 and IntCum ≈ 0.368*Tf, about 9400 for Tf 25550.
+            ' This equals Tf - (1 - e^(-LambdaS*Tf))/LambdaS. For example, HalfLife = 0.693*Tf
+            ' gives LambdaS*Tf = 1 and IntCum ≈ 0.368*Tf, about 9400 for Tf 25550.
             IntCum = (Exp(-LambdaS * Tf) - Exp(-LambdaS * 0)) / LambdaS + Tf
             If Double.IsNaN(IntCum) Then IntCum = 0 'divide by zero
 
